@@ -194,7 +194,7 @@ Partial Public Class FormFormulaWriter
     End Sub
 #End Region
 
-    Public Overrides Sub F9hkYZ(Args As Object())
+    Public Overrides Sub ProcessControllerMessage(Args As Object())
         ' Args must be non-null. Args(1) is read without a length check, so a missing or mistyped
         ' second argument is caught and ignored in each case. Unrecognized kinds do nothing.
         If Args.Count <> 0 AndAlso TypeOf Args(0) Is EventArgsType.StatusKind Then
@@ -218,7 +218,7 @@ Partial Public Class FormFormulaWriter
         End If
     End Sub
 
-    Public Overrides Function IuIGCZ(Kind As [Enum], Args As Object()) As Object
+    Public Overrides Function ExecuteCommand(Kind As [Enum], Args As Object()) As Object
         ' Any Kind that is not a CommandKind throws. CommandKind values without a case return
         ' Nothing.
         If Not TypeOf Kind Is EventArgsType.CommandKind Then

@@ -31,7 +31,7 @@ Public Class DownloadWebView
     Public Event XEndsDownloading As EventHandler(Of EventArgs) Implements BrowserControlAdapter.XEndsDownloading
     Public Event XDocumentLoadedOrCancelled As EventHandler(Of EventArgs) Implements BrowserControlAdapter.XDocumentLoadedOrCancelled
 
-    Public Sub StopLoading()
+    Public Sub StopLoading() Implements BrowserControlAdapter.StopLoading
         MyBase.Stop()
 
         '
@@ -57,14 +57,14 @@ Public Class DownloadWebView
     ''' <summary>
     ''' Returns the url currently shown
     ''' </summary>
-    Public Function GetCurrentUrl() As Uri
+    Public Function GetCurrentUrl() As Uri Implements BrowserControlAdapter.GetUrl
         Return Muri
     End Function
 
     ''' <summary>
     ''' Load the given url, using the cached html if there is one
     ''' </summary>
-    Public Sub NavigateTo(purl As Uri)
+    Public Sub NavigateTo(purl As Uri) Implements BrowserControlAdapter.SetUrl
         ' LoadUrl is an Async Sub, so this returns once the download starts; the outcome arrives
         ' through the events.
         LoadUrl(purl, True)

@@ -64,10 +64,10 @@ Partial Public Class EditorTextArea
                                            ' Commands 6 and 7 have a separate WPF form. Here the
                                            ' choice comes from FontSettings.IsWpf, not this
                                            ' control's Platform.
-                                           InsertText(CStr(If(FontSettings.IsWpf(), KeyCommands.Command6Wpf(), KeyCommands.Command6())))
+                                           InsertText(CStr(If(FontSettings.IsWpf(), KeyCommands.Command6Alternate(), KeyCommands.Command6())))
                                        End If
                                        If e.IsKeyDown(Keys.D7, Keys.Control Or Keys.Shift) Then
-                                           InsertText(CStr(If(FontSettings.IsWpf(), KeyCommands.Command7Wpf(), KeyCommands.Command7())))
+                                           InsertText(CStr(If(FontSettings.IsWpf(), KeyCommands.Command7Alternate(), KeyCommands.Command7())))
                                        End If
                                        If e.IsKeyDown(Keys.D8, Keys.Control Or Keys.Shift) Then
                                            InsertText(CStr(KeyCommands.Command8()))
@@ -97,11 +97,11 @@ Partial Public Class EditorTextArea
         Return MyBase.Selection.Start
     End Function
 
-    Public Function GetFontSize() As FontSettings.EditorMode Implements DialogParent.GetFontSize
+    Public Function GetFontSize() As FontSettings.EditorMode Implements DialogParent.GetTextSize
         Return FontMode
     End Function
 
-    Public Sub SetFontSize(Value As FontSettings.EditorMode) Implements DialogParent.SetFontSize
+    Public Sub SetFontSize(Value As FontSettings.EditorMode) Implements DialogParent.SetTextSize
         FontMode = Value
         ' The base font is captured only on the first call, so sizes stay relative to the original
         ' font. For example, with a base of 10, Gross gives 11 and Klein gives 9, and choosing
@@ -120,7 +120,7 @@ Partial Public Class EditorTextArea
         End Select
     End Sub
 
-    Public Function GetNullValue() As Object Implements DialogParent.GetNullValue
+    Public Function GetNullValue() As Object Implements DialogParent.GetIsWpfPlatform
         Return False
     End Function
 
@@ -130,7 +130,7 @@ Partial Public Class EditorTextArea
 
     End Function
 
-    Public Sub InsertPlatformText() Implements DialogParent.InsertPlatformText
+    Public Sub InsertPlatformText() Implements DialogParent.InsertLineBreak
         If MyBase.Platform.IsWpf Then
             InsertText(DirectCast(EncodedStrings.DecodeString081(), String))
         Else
@@ -138,12 +138,12 @@ Partial Public Class EditorTextArea
         End If
     End Sub
 
-    Public Sub FocusEditor() Implements DialogParent.FocusEditor
+    Public Sub FocusEditor()
         Focus()
         MvvcBindings.InvokeNativeSub(Me, DirectCast(EncodedStrings.DecodeString084(), String))
     End Sub
 
-    Public Sub ReplaceWithClipboard() Implements DialogParent.ReplaceWithClipboard
+    Public Sub ReplaceWithClipboard()
         Dim Str = Clipboard2.GetClipboardText()
         ' The first replacement runs before the second, so the second sees its output. Its results
         ' are the same strings InsertPlatformText inserts.

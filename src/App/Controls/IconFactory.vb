@@ -107,6 +107,14 @@ Public Class IconFactory
         Return bmp
     End Function
 
+    ''' <summary>
+    ''' The image of a tile: its figure drawn framed at the given size, on the given background.
+    ''' A tile without a figure gets the empty frame.
+    ''' </summary>
+    Public Shared Function GetImage(figure As IDrawingFigure, iconSize As Integer, imageType As EImageType, background As Color?) As Image
+        Return CreateIcon(figure, iconSize, PaletteWindow.FigureView.FrameKind.Framed, background)
+    End Function
+
     Private Shared Function CreateMenuGlyph() As Bitmap
         Dim image = New Bitmap(50, 50, PixelFormat.Format32bppRgba)
         Dim g = New Graphics(image)

@@ -149,14 +149,14 @@ Partial Public Class InputDialog
     ''' text when FontSettings.UseAlternateGlyphs() is true.
     ''' </summary>
     Private Sub OnTextBoxKeyDown(sender As Object, e As KeyEventArgs)
-        If e.IsKeyDown(Keys.F9, Keys.Control Or Keys.Shift) Then InsertText(CStr(KeyCommands.F9Text(Nothing)))
-        If e.IsKeyDown(Keys.F10, Keys.Control Or Keys.Shift) Then InsertText(CStr(KeyCommands.F10Text(Nothing)))
-        If e.IsKeyDown(Keys.F11, Keys.Control Or Keys.Shift) Then InsertText(CStr(KeyCommands.F11Text(Nothing)))
-        If e.IsKeyDown(Keys.F12, Keys.Control Or Keys.Shift) Then InsertText(CStr(KeyCommands.F12Text(Nothing)))
-        If e.IsKeyDown(Keys.F13, Keys.Control Or Keys.Shift) Then InsertText(CStr(KeyCommands.F13Text(Nothing)))
-        If e.IsKeyDown(Keys.F14, Keys.Control Or Keys.Shift) Then InsertText(CStr(If(FontSettings.UseAlternateGlyphs(), KeyCommands.F14AlternateText(Nothing), KeyCommands.F14Text(Nothing))))
-        If e.IsKeyDown(Keys.F15, Keys.Control Or Keys.Shift) Then InsertText(CStr(If(FontSettings.UseAlternateGlyphs(), KeyCommands.F15AlternateText(Nothing), KeyCommands.F15Text(Nothing))))
-        If e.IsKeyDown(Keys.F16, Keys.Control Or Keys.Shift) Then InsertText(CStr(KeyCommands.F16Text(Nothing)))
+        If e.IsKeyDown(Keys.F9, Keys.Control Or Keys.Shift) Then InsertText(CStr(KeyCommands.Command1(Nothing)))
+        If e.IsKeyDown(Keys.F10, Keys.Control Or Keys.Shift) Then InsertText(CStr(KeyCommands.Command2(Nothing)))
+        If e.IsKeyDown(Keys.F11, Keys.Control Or Keys.Shift) Then InsertText(CStr(KeyCommands.Command3(Nothing)))
+        If e.IsKeyDown(Keys.F12, Keys.Control Or Keys.Shift) Then InsertText(CStr(KeyCommands.Command4(Nothing)))
+        If e.IsKeyDown(Keys.F13, Keys.Control Or Keys.Shift) Then InsertText(CStr(KeyCommands.Command5(Nothing)))
+        If e.IsKeyDown(Keys.F14, Keys.Control Or Keys.Shift) Then InsertText(CStr(If(FontSettings.UseAlternateGlyphs(), KeyCommands.Command6Alternate(Nothing), KeyCommands.Command6(Nothing))))
+        If e.IsKeyDown(Keys.F15, Keys.Control Or Keys.Shift) Then InsertText(CStr(If(FontSettings.UseAlternateGlyphs(), KeyCommands.Command7Alternate(Nothing), KeyCommands.Command7(Nothing))))
+        If e.IsKeyDown(Keys.F16, Keys.Control Or Keys.Shift) Then InsertText(CStr(KeyCommands.Command8(Nothing)))
     End Sub
 
     Private Sub OnTextBoxTextChanging(sender As Object, e As TextChangingEventArgs)

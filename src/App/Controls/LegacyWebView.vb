@@ -30,7 +30,7 @@ Namespace App.Controls
   ''' <summary>
   ''' Goes forward of one page in the browsing history.
   ''' </summary>
-  Public Sub StepForward() Implements BrowserControlAdapter.StepForward
+  Public Sub StepForward() Implements BrowserControlAdapter.GoForward
    MyBase.GoForward()
   End Sub
 
@@ -45,7 +45,7 @@ Namespace App.Controls
   ''' Sets the HTML of the current document.
   ''' </summary>
   ''' <param name="html">Html content to set. Cannot be null</param>
-  Public Sub ShowHtml(html As String, Optional baseUri As Uri = Nothing) Implements BrowserControlAdapter.ShowHtml
+  Public Sub ShowHtml(html As String, Optional baseUri As Uri = Nothing) Implements BrowserControlAdapter.LoadDocument
    ' baseUri is not passed on, and the HTML loads with no base URI.
    MyBase.LoadHtml(html, Nothing)
   End Sub
@@ -54,7 +54,7 @@ Namespace App.Controls
   ''' Executes script in the context of the main frame, passing out the string value of the result. 
   ''' </summary>
   ''' <param name="script">Script to execute</param>
-  Public Function RunScript(script As String) As String Implements BrowserControlAdapter.RunScript
+  Public Function RunScript(script As String) As String
    ' The script is placed between a fixed prefix and suffix before it runs in the main frame.
    Return MyBase.ExecuteScript(CStr(EncodedStrings.DecodeString094()) & script & CStr(EncodedStrings.DecodeString095()))
   End Function

@@ -106,7 +106,7 @@ Partial Public Class PaletteWindow
     End Sub
     #End Region
 
-    Public Overrides Sub OnCommandExecuted(args As Object())
+    Public Overrides Sub ProcessControllerMessage(args As Object())
     End Sub
     
     ''' <summary>

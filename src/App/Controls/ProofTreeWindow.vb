@@ -6,7 +6,7 @@ Partial Public Class ProofTreeWindow
 	Inherits ViewForm
 	
 	Private presenterCore As Object
-	Private presenter As HelpWindow
+	<Binding> Public presenter As HelpWindow
 	
 	'The tree grid; its Expanded and Collapsed events are handled
 	Private WithEvents treeGridView1 As TreeGridView
@@ -183,7 +183,7 @@ Partial Public Class ProofTreeWindow
 		Return TreeItemExtensions.GetSelectedVisualProofNode(Of TreeNodeItem)(DirectCast(presenter.Model.GetRoot(), ITreeItem), true)
 	End Function
 	Public Sub OpenUrl()
-		HelpLauncher.Open(DirectCast(EncodedStrings.DecodeString161(), String))
+		HelpLauncher.__na5da9841fa3011b3c456f511(DirectCast(EncodedStrings.DecodeString161(), String))
 	End Sub
 	Public Sub NotifyStateChanged()
 		EventRaiser.Raise(Of EventArgsType)(New Object() {EventArgsType.StatusKind.StateChanged, Me})
@@ -199,7 +199,7 @@ Partial Public Class ProofTreeWindow
 	''' <remarks></remarks>
 	#Disable Warning BC42105 ' Function doesn't return a value on all code paths
 	#Disable Warning BC42105 ' Function doesn't return a value on all code paths
-	Public Overrides Sub HandleCommand(ParamArray vim as Object())
+	Public Overrides Sub ProcessControllerMessage(vim as Object())
 		' A call with no arguments, or whose first argument is not a PresenterCommand, is ignored
 		' without even setting the focus.
 		If vim.Count <> 0 AndAlso TypeOf vim(0) Is HelpWindow.PresenterCommand Then
@@ -245,7 +245,7 @@ Partial Public Class ProofTreeWindow
 	''' <param name="vie"></param>
 	''' <returns></returns>
 	''' <remarks></remarks>
-	Public Overrides Function CreateCommandState(ByVal vie As [Enum], ByVal lgs() As Object) As Object
+	Public Overrides Function ExecuteCommand(ByVal vie As [Enum], ByVal lgs() As Object) As Object
 		' This always returns Nothing, whatever the event or arguments.
 		Return Nothing
 	End Function

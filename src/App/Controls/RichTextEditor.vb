@@ -37,14 +37,14 @@ Partial Public Class RichTextEditor : Inherits RichTextArea : Implements DialogP
                                 ' Each Ctrl+Shift+digit inserts its shortcut text. Digits 6 and 7
                                 ' switch to their alternate text when alternate symbols are in
                                 ' use.
-                                If e.IsKeyDown(Keys.D1, Keys.Control Or Keys.Shift) Then InsertText(CStr(KeyCommands.Shortcut1()))
-                                If e.IsKeyDown(Keys.D2, Keys.Control Or Keys.Shift) Then InsertText(CStr(KeyCommands.Shortcut2()))
-                                If e.IsKeyDown(Keys.D3, Keys.Control Or Keys.Shift) Then InsertText(CStr(KeyCommands.Shortcut3()))
-                                If e.IsKeyDown(Keys.D4, Keys.Control Or Keys.Shift) Then InsertText(CStr(KeyCommands.Shortcut4()))
-                                If e.IsKeyDown(Keys.D5, Keys.Control Or Keys.Shift) Then InsertText(CStr(KeyCommands.Shortcut5()))
-                                If e.IsKeyDown(Keys.D6, Keys.Control Or Keys.Shift) Then InsertText(CStr(If(FontSettings.UsesAlternateSymbols(), KeyCommands.Shortcut6Alternate(), KeyCommands.Shortcut6())))
-                                If e.IsKeyDown(Keys.D7, Keys.Control Or Keys.Shift) Then InsertText(CStr(If(FontSettings.UsesAlternateSymbols(), KeyCommands.Shortcut7Alternate(), KeyCommands.Shortcut7())))
-                                If e.IsKeyDown(Keys.D8, Keys.Control Or Keys.Shift) Then InsertText(CStr(KeyCommands.Shortcut8()))
+                                If e.IsKeyDown(Keys.D1, Keys.Control Or Keys.Shift) Then InsertText(CStr(KeyCommands.Command1()))
+                                If e.IsKeyDown(Keys.D2, Keys.Control Or Keys.Shift) Then InsertText(CStr(KeyCommands.Command2()))
+                                If e.IsKeyDown(Keys.D3, Keys.Control Or Keys.Shift) Then InsertText(CStr(KeyCommands.Command3()))
+                                If e.IsKeyDown(Keys.D4, Keys.Control Or Keys.Shift) Then InsertText(CStr(KeyCommands.Command4()))
+                                If e.IsKeyDown(Keys.D5, Keys.Control Or Keys.Shift) Then InsertText(CStr(KeyCommands.Command5()))
+                                If e.IsKeyDown(Keys.D6, Keys.Control Or Keys.Shift) Then InsertText(CStr(If(FontSettings.UseAlternateGlyphs(), KeyCommands.Command6Alternate(), KeyCommands.Command6())))
+                                If e.IsKeyDown(Keys.D7, Keys.Control Or Keys.Shift) Then InsertText(CStr(If(FontSettings.UseAlternateGlyphs(), KeyCommands.Command7Alternate(), KeyCommands.Command7())))
+                                If e.IsKeyDown(Keys.D8, Keys.Control Or Keys.Shift) Then InsertText(CStr(KeyCommands.Command8()))
                             End Sub
     End Sub
 
@@ -122,7 +122,7 @@ Partial Public Class RichTextEditor : Inherits RichTextArea : Implements DialogP
         MvvcBindings.InvokeNativeSub(Me, EncodedStrings.DecodeString008())
     End Sub
 
-    Public Function GetSelfObject() As Object Implements DialogParent.GetSelfObject
+    Public Function GetSelfObject() As Object Implements DialogParent.GetHostControl
         Return Me
     End Function
 
@@ -167,7 +167,7 @@ Partial Public Class RichTextEditor : Inherits RichTextArea : Implements DialogP
         End Select
     End Sub
 
-    Private Function GetHasFocus() As Boolean Implements DialogParent.GetHasFocus
+    Private Function GetHasFocus() As Boolean
         Return HasFocus
     End Function
 
@@ -186,19 +186,19 @@ Partial Public Class RichTextEditor : Inherits RichTextArea : Implements DialogP
         End If
     End Sub
 
-    Public Sub FocusEditor() Implements DialogParent.FocusEditor
+    Public Sub FocusEditor()
         Focus()
     End Sub
 
-    Public Sub RequestCopy() Implements DialogParent.RequestCopy
+    Public Sub RequestCopy()
         MvvcBindings.InvokeNativeSub(Me, EncodedStrings.DecodeString091())
     End Sub
 
-    Public Sub RequestCut() Implements DialogParent.RequestCut
+    Public Sub RequestCut()
         MvvcBindings.InvokeNativeSub(Me, EncodedStrings.DecodeString090())
     End Sub
 
-    Public Sub RequestPaste() Implements DialogParent.RequestPaste
+    Public Sub RequestPaste()
         MvvcBindings.InvokeNativeSub(Me, EncodedStrings.DecodeString089())
     End Sub
 
@@ -214,7 +214,7 @@ Partial Public Class RichTextEditor : Inherits RichTextArea : Implements DialogP
         End If
     End Sub
 
-    Public Async Function TryInsertBytesAsync(pseed() As Byte, Optional byterangestart As Integer? = Nothing, Optional obj As Object = Nothing) As Task(Of Boolean) Implements DialogParent.TryInsertBytesAsync
+    Public Async Function TryInsertBytesAsync(pseed() As Byte, Optional byterangestart As Integer? = Nothing, Optional obj As Object = Nothing) As Task(Of Boolean)
         Dim contents As List(Of Object) = Await MvvcBindings.InvokeNativeFunctionAsync(Me, EncodedStrings.DecodeString007(), 200, pseed, byterangestart, obj)
         Dim contentsunpacked As Boolean
         ' Assigning Nothing to a Boolean gives False. A missing, empty or non-Boolean result
@@ -227,7 +227,7 @@ Partial Public Class RichTextEditor : Inherits RichTextArea : Implements DialogP
         Return contentsunpacked
     End Function
 
-    Public Async Function ReadClipboardAsync() As Task(Of Tuple(Of Byte(), Integer, Object)) Implements DialogParent.ReadClipboardAsync
+    Public Async Function ReadClipboardAsync() As Task(Of Tuple(Of Byte(), Integer, Object))
         Dim contents As List(Of Object) = Await MvvcBindings.InvokeNativeFunctionAsync(Me, EncodedStrings.DecodeString006(), 200)
         Dim contentsunpacked As Tuple(Of Byte(), Integer, Object)    'Byte(), Integer, Object
         ' Needs at least three values, with a Byte() first and an Integer second. The third may be
@@ -241,7 +241,7 @@ Partial Public Class RichTextEditor : Inherits RichTextArea : Implements DialogP
         Return contentsunpacked
     End Function
 
-    Public Async Sub PasteNewestImageAsync() Implements DialogParent.PasteNewestImageAsync
+    Public Async Sub PasteNewestImageAsync()
         ' Stays set across the await, so every TextChanged raised during the insert is skipped.
         _internalingest = True
         Try
@@ -254,7 +254,7 @@ Partial Public Class RichTextEditor : Inherits RichTextArea : Implements DialogP
         _internalingest = False
     End Sub
 
-    Public Async Sub PasteOldestImageAsync() Implements DialogParent.PasteOldestImageAsync
+    Public Async Sub PasteOldestImageAsync()
         _internalingest = True
         Try
             Dim item As ClipboardItem = _clipboard.Oldest()
@@ -266,7 +266,7 @@ Partial Public Class RichTextEditor : Inherits RichTextArea : Implements DialogP
         _internalingest = False
     End Sub
 
-    Public Sub PickForegroundColor() Implements DialogParent.PickForegroundColor
+    Public Sub PickForegroundColor()
         Dim dlg As New ColorDialog With {
             .Color = SelectionForeground
         }
@@ -276,7 +276,7 @@ Partial Public Class RichTextEditor : Inherits RichTextArea : Implements DialogP
         End If
     End Sub
 
-    Public Sub PickFont() Implements DialogParent.PickFont
+    Public Sub PickFont()
         ' Captured before the dialog opens, and restored only on Gtk.
         Dim savedSelection = Selection
         Dim dlg As New FontDialog()
@@ -295,13 +295,13 @@ Partial Public Class RichTextEditor : Inherits RichTextArea : Implements DialogP
         End If
     End Sub
 
-    Public Sub ResetForegroundColor() Implements DialogParent.ResetForegroundColor
+    Public Sub ResetForegroundColor()
         SelectionForeground = Me.TextColor
         If Platform.IsGtk OrElse Platform.IsMac Then
             RefreshHistory()
         End If
     End Sub
-    Public Sub ResetFont() Implements DialogParent.ResetFont
+    Public Sub ResetFont()
         SelectionFont = Font
         If Platform.IsGtk OrElse Platform.IsMac Then
             RefreshHistory()
@@ -312,7 +312,7 @@ Partial Public Class RichTextEditor : Inherits RichTextArea : Implements DialogP
         MyBase.SelectAll()
     End Sub
 
-    Public Async Sub AppendTextAsync(text As String) Implements DialogParent.AppendTextAsync
+    Public Async Sub AppendTextAsync(text As String) Implements DialogParent.AppendText
         Append(text, True)
         SetSelection(Integer.MaxValue, 0)
         If Platform.IsGtk Then

@@ -66,10 +66,10 @@ Partial Public Class SingleLineTextBox
                                 If e.IsKeyDown(Keys.D6, Keys.Control Or Keys.Shift) Then
                                     ' The variant is picked from FontSettings.IsAlternateMode at
                                     ' the moment the key is pressed.
-                                    WriteText(CStr(If(FontSettings.IsAlternateMode(), KeyCommands.Command6Alternate(Nothing), KeyCommands.Command6(Nothing))))
+                                    WriteText(CStr(If(FontSettings.UseAlternateGlyphs(), KeyCommands.Command6Alternate(Nothing), KeyCommands.Command6(Nothing))))
                                 End If
                                 If e.IsKeyDown(Keys.D7, Keys.Control Or Keys.Shift) Then
-                                    WriteText(CStr(If(FontSettings.IsAlternateMode(), KeyCommands.Command7Alternate(Nothing), KeyCommands.Command7(Nothing))))
+                                    WriteText(CStr(If(FontSettings.UseAlternateGlyphs(), KeyCommands.Command7Alternate(Nothing), KeyCommands.Command7(Nothing))))
                                 End If
                                 If e.IsKeyDown(Keys.D8, Keys.Control Or Keys.Shift) Then
                                     WriteText(CStr(KeyCommands.Command8(Nothing)))
@@ -80,25 +80,25 @@ Partial Public Class SingleLineTextBox
 
 #Region "Properties"
 
-    Public Function AsControl() As Object Implements DialogParent.AsControl
+    Public Function AsControl() As Object Implements DialogParent.GetHostControl
         Return Me
     End Function
 
-    Public Function ReadText() As String Implements DialogParent.ReadText
+    Public Function ReadText() As String Implements DialogParent.GetText
         Return If(Me.Text, String.Empty)
     End Function
 
     ''' <summary>
     ''' A null value is rejected here, while ReadText turns a null Text into an empty string.
     ''' </summary>
-    Public Sub AssignText(value As String) Implements DialogParent.AssignText
+    Public Sub AssignText(value As String) Implements DialogParent.SetText
         If value Is Nothing Then
             Throw New ArgumentNullException()
         End If
         Me.Text = value
     End Sub
 
-    Public Function ReadSelectedText() As String Implements DialogParent.ReadSelectedText
+    Public Function ReadSelectedText() As String Implements DialogParent.GetSelectedText
         Return If(MyBase.SelectedText, String.Empty)
     End Function
 
@@ -106,11 +106,11 @@ Partial Public Class SingleLineTextBox
         Return MyBase.Selection.Start
     End Function
 
-    Public Function GetFontStep() As FontSettings.EditorMode Implements DialogParent.GetFontStep
+    Public Function GetFontStep() As FontSettings.EditorMode Implements DialogParent.GetTextSize
         Return _XFontEffect
     End Function
 
-    Public Sub SetFontStep(value As FontSettings.EditorMode) Implements DialogParent.SetFontStep
+    Public Sub SetFontStep(value As FontSettings.EditorMode) Implements DialogParent.SetTextSize
         _XFontEffect = value
         ' The base font is taken only on the first call, so steps never add up. For example, with
         ' a base size of 10, Bigger gives 11, Bigger again still gives 11, and Smaller gives 9.
@@ -130,7 +130,7 @@ Partial Public Class SingleLineTextBox
         End Select
     End Sub
 
-    Public Function AcceptsReturn() As Object Implements DialogParent.AcceptsReturn
+    Public Function AcceptsReturn() As Object Implements DialogParent.GetIsWpfPlatform
         Return False
     End Function
 
@@ -138,7 +138,7 @@ Partial Public Class SingleLineTextBox
     ''' The interface member is implemented privately so it does not clash with the inherited
     ''' HasFocus.
     ''' </summary>
-    Private ReadOnly Property iHasFocus As Boolean Implements DialogParent.HasFocus
+    Private ReadOnly Property iHasFocus As Boolean
         Get
             Return Me.HasFocus
         End Get
@@ -148,25 +148,25 @@ Partial Public Class SingleLineTextBox
 
 #Region "Methods"
 
-    Public Sub InsertNewLine() Implements DialogParent.InsertNewLine
+    Public Sub InsertNewLine() Implements DialogParent.InsertLineBreak
         WriteText(DirectCast(EncodedStrings.DecodeString083(), String))
     End Sub
 
-    Public Sub PasteSingleLine() Implements DialogParent.PasteSingleLine
+    Public Sub PasteSingleLine()
         Dim r As String = Clipboard2.GetClipboardText()
         r = r.Replace(Environment.NewLine, DirectCast(EncodedStrings.DecodeString083(), String))
         WriteText(r)
     End Sub
 
-    Public Sub SmartWriteText(TextToInsert As String) Implements DialogParent.SmartWriteText
+    Public Sub WriteText(TextToInsert As String) Implements DialogParent.WriteText
         LogicPaletStd.SmartWriter.SmartWrite(Me, TextToInsert)
     End Sub
 
-    Public Shadows Sub SelectAll() Implements DialogParent.SelectAll
+    Public Shadows Sub SelectAll() Implements DialogParent.SelectAllText
         MyBase.SelectAll()
     End Sub
 
-    Public Sub AppendSingleLine(s As String) Implements DialogParent.AppendSingleLine
+    Public Sub AppendSingleLine(s As String) Implements DialogParent.AppendText
         ' The text is added at the end of Text, not at the caret, with breaks swapped for the
         ' marker.
         Me.Text = Me.Text & s.Replace(Environment.NewLine, DirectCast(EncodedStrings.DecodeString083(), String))
