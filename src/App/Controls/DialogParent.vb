@@ -32,8 +32,11 @@ Public NotInheritable Class SmartWriter
     ''' </summary>
     Public Shared Sub SmartWrite(editor As Object, text As String)
         Dim start As Integer = editor.Selection.Start
+        ' The length left without the selection: the editor may write other text than given
+        ' (SingleLineTextBox turns line breaks into the marker), so the caret follows the growth.
+        Dim rest As Integer = editor.Text.Length - editor.SelectedText.Length
         editor.SelectedText = text
-        editor.CaretIndex = start + text.Length
+        editor.CaretIndex = start + editor.Text.Length - rest
     End Sub
 End Class
 
