@@ -5,6 +5,7 @@ Public Class EditorTests
         CallPrivate(control, name, e)
     End Sub
 
+    ' Posted continuations (the history's delayed reads) can wait long on an idle loop here: wake it often.
     Private Shared Sub Pump(milliseconds As Integer)
         For i = 1 To milliseconds \ 25 : Wait(25) : Next
     End Sub
