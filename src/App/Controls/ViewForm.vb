@@ -65,13 +65,12 @@ Namespace App.Controls
                                 MainWindowGuard.NavigateBack()
                                 Return
                                End If
-                               ' On GTK, closing the main form disposes every window and quits
-                               ' explicitly.
+                               ' On GTK, closing the main form disposes every other window, so the
+                               ' main form is the last one and its close quits the application.
                                If Me.Platform.IsGtk Then
                                 For Each u In Application.Instance.Windows
-                                 u.Dispose()
+                                 If u IsNot Me Then u.Dispose()
                                 Next
-                                Application.Instance.Quit()
                                End If
                               End Sub
   End Sub
