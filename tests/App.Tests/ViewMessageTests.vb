@@ -32,6 +32,8 @@ Public Class ViewMessageTests
                 For Each i In {1, 2, 3, 5, 6} : items(i).PerformClick() : Next
                 Assert.True(Registered(Of FormFormulaWriter)().Visible)
                 Assert.True(Registered(Of ProofTreeWindow)().Visible)
+                Registered(Of FormFormulaWriter)().HideForm()
+                Registered(Of ProofTreeWindow)().HideForm()
             End Sub)
     End Sub
 
