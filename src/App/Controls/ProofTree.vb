@@ -145,10 +145,10 @@ Public Class HelpWindow
     End Sub
 
     ''' <summary>
-    ''' Each node moves up a level, just after its parent.
+    ''' Each node moves up a level, just after its parent; the last first, so siblings keep their order.
     ''' </summary>
     Public Sub Outdent(nodes As VisualProofNode())
-        For Each node In nodes
+        For Each node In nodes.Reverse()
             Dim parent = DirectCast(node.Parent, TreeGridItem)
             Dim grandParent = TryCast(parent.Parent, TreeGridItem)
             If grandParent IsNot Nothing Then
@@ -161,22 +161,25 @@ Public Class HelpWindow
 
     Public Sub MoveUp(nodes As VisualProofNode())
         For Each node In nodes
-            MoveAmongSiblings(node, -1)
+            MoveAmongSiblings(node, -1, nodes)
         Next
         ShowKeepingSelection(nodes)
     End Sub
 
     Public Sub MoveDown(nodes As VisualProofNode())
         For Each node In nodes.Reverse()
-            MoveAmongSiblings(node, 1)
+            MoveAmongSiblings(node, 1, nodes)
         Next
         ShowKeepingSelection(nodes)
     End Sub
 
-    Private Shared Sub MoveAmongSiblings(node As VisualProofNode, offset As Integer)
+    ''' <summary>
+    ''' A node does not pass a selected sibling that could not move, so a selected block keeps its order.
+    ''' </summary>
+    Private Shared Sub MoveAmongSiblings(node As VisualProofNode, offset As Integer, nodes As VisualProofNode())
         Dim siblings = DirectCast(node.Parent, TreeGridItem).Children
         Dim index = siblings.IndexOf(node)
-        If index + offset >= 0 AndAlso index + offset < siblings.Count Then
+        If index + offset >= 0 AndAlso index + offset < siblings.Count AndAlso Not nodes.Contains(siblings(index + offset)) Then
             siblings.RemoveAt(index)
             siblings.Insert(index + offset, node)
         End If
