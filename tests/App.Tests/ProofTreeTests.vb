@@ -13,11 +13,9 @@ Public Class ProofTreeTests
                 DirectCast(writer.Menu.Items.OfType(Of ActionMenu)().First().Items(4), ButtonMenuItem).PerformClick()
             End Sub)
         Wait(100)
-        Return Run(Function()
-                       Dim window = ViewForm.AllInstances().OfType(Of ProofTreeWindow)().First()
-                       window.Reset()
-                       Return window
-                   End Function)
+        Dim window = Run(Function() ViewForm.AllInstances().OfType(Of ProofTreeWindow)().First())
+        Use(window, "Rebuild from input")
+        Return window
     End Function
 
     Private Shared Function Grid(window As ProofTreeWindow) As TreeGridView
@@ -27,6 +25,10 @@ Public Class ProofTreeTests
     Private Shared Function Shown(window As ProofTreeWindow) As VisualProofNode
         Return DirectCast(Grid(window).DataStore, VisualProofNode)
     End Function
+
+    Private Shared Sub SetInput(text As String)
+        Run(Sub() EventRaiser.GetInstance(Of EventArgsType)().__n3fa3454d96333fde8d620741.Text = text)
+    End Sub
 
     ' The tree as "a(b,c),d".
     Private Shared Function Outline(node As VisualProofNode) As String
@@ -108,5 +110,86 @@ Public Class ProofTreeTests
         Use(window, "Set status…")
         Assert.Equal(IconKind.Magenta, Shown(window).Nodes(1).GetIcon())
         Assert.Equal(IconKind.Unknown, Shown(window).Nodes(0).GetIcon())
+    End Sub
+    <Fact>
+    Public Sub TreeEntriesExportRebuildRedrawAndOpenThePage()
+        Dim window = Open("a|  b|c")
+        Dim file = Path.Combine(Path.GetTempPath(), "prooftree-" & Guid.NewGuid().ToString("N") & ".txt")
+        AnswerNextDialog(Of Gtk.FileChooserDialog)(Gtk.ResponseType.Accept,
+            Sub(d)
+                d.SetCurrentFolder(Path.GetDirectoryName(file))
+                d.CurrentName = Path.GetFileName(file)
+            End Sub)
+        Use(window, "Export outline…")
+        Assert.Equal(String.Join(Environment.NewLine, "a", "  b", "c"), IO.File.ReadAllText(file))
+        Use(window, "Indent", 2)
+        SetInput(IO.File.ReadAllText(file))
+        Use(window, "Redraw")
+        Assert.Equal("a(b,c)", Outline(Shown(window)))
+        Use(window, "Rebuild from input")
+        Assert.Equal("a(b),c", Outline(Shown(window)))
+        IO.File.Delete(file)
+
+        Dim log = file & ".log"
+        Environment.SetEnvironmentVariable("XDG_OPEN_LOG", log)
+        Use(window, "Open web page")
+        For i = 1 To 50
+            If IO.File.Exists(log) AndAlso IO.File.ReadAllText(log).EndsWith(vbLf) Then Exit For
+            Wait(100)
+        Next
+        Assert.Equal("hidden:DecodeString161", IO.File.ReadAllText(log).Trim())
+        IO.File.Delete(log)
+    End Sub
+
+    <Fact>
+    Public Sub PresenterCommandsShowWhatTheyName()
+        Dim window = Open("a|b")
+        Dim send = Sub(args As Object()) Run(Sub() window.presenter.View.ProcessControllerMessage(args))
+        send({HelpWindow.PresenterCommand.ShowNewRule})
+        Assert.Equal("", Outline(Shown(window)))
+        SetInput("x")
+        send({HelpWindow.PresenterCommand.ShowNewHistory})
+        Assert.Equal("a,b", Outline(Shown(window)))
+        Dim other As New VisualProofNode()
+        other.AddChild(New VisualProofNode("z"))
+        send({HelpWindow.PresenterCommand.ShowNewTree, other})
+        Assert.Same(other, Shown(window))
+        send({HelpWindow.PresenterCommand.ShowNewEmptyTree})
+        Assert.Equal("x", Outline(Shown(window)))
+        SetInput("a" & vbLf & "b")
+        send({HelpWindow.PresenterCommand.ShowNewEmptyTree})
+        Use(window, Nothing, 1)
+        send({HelpWindow.PresenterCommand.ShowNewEmptyTree})
+        Assert.Null(Run(Function() window.FindSelectedItem()))
+        send({HelpWindow.PresenterCommand.SelectRows, New Integer() {1}})
+        Run(Sub()
+                Assert.Equal("b", window.GetSelectedItems().Single().GetLabel())
+                Assert.Same(window.GetSelectedItems()(0), window.FindSelectedItem())
+                Grid(window).Focus()
+            End Sub)
+        send({HelpWindow.PresenterCommand.Clear})
+        Run(Sub() Assert.True(Grid(window).HasFocus))
+    End Sub
+
+    <Fact>
+    Public Sub NodesKeepLabelAndIconAndReportStateChanged()
+        Dim window = Open("a")
+        Dim posted As Object() = Nothing
+        Dim handler As EventHandler(Of Object()) = Sub(sender, args) If sender Is GetType(EventArgsType) Then posted = args
+        Run(Sub()
+                Dim node As App.Controls.ITreeItem = Shown(window).Nodes(0)
+                Assert.Equal("a", node.GetLabel())
+                Assert.Same(SwatchFactory.YellowSwatch, DirectCast(node, TreeNodeItem).Values(1))
+                node.ApplyIcon(IconKind.Gray)
+                Assert.Same(SwatchFactory.GraySwatch, DirectCast(node, TreeNodeItem).Values(1))
+                node.ApplyIcon(IconKind.None)
+                Assert.Equal(IconKind.None, node.GetIcon())
+                Assert.Same(SwatchFactory.YellowSwatch, DirectCast(node, TreeNodeItem).Values(1))
+                Assert.Throws(Of InvalidOperationException)(Sub() node.AddChild(Nothing))
+                AddHandler EventRaiser.ControllerMessagePosted, handler
+                window.NotifyStateChanged()
+                RemoveHandler EventRaiser.ControllerMessagePosted, handler
+            End Sub)
+        Assert.Equal(New Object() {EventArgsType.StatusKind.StateChanged, window}, posted)
     End Sub
 End Class

@@ -49,6 +49,9 @@ Partial Public Class ProofTreeWindow
     ''' Shows the tree under node; Nothing shows an empty tree.
     ''' </summary>
     Public Sub ExecuteAsync(node As VisualProofNode)
+        ' Cleared through the grid's selection event first: a new DataStore drops the selection
+        ' without that event, leaving the nodes' Selected flags and the grid's last rows stale.
+        treeGridView1.UnselectAll()
         treeGridView1.DataStore = If(node, New VisualProofNode())
     End Sub
 
