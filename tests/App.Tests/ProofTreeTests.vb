@@ -162,13 +162,14 @@ Public Class ProofTreeTests
         send({HelpWindow.PresenterCommand.ShowNewEmptyTree})
         Assert.Null(Run(Function() window.FindSelectedItem()))
         send({HelpWindow.PresenterCommand.SelectRows, New Integer() {1}})
-        Run(Sub()
-                Assert.Equal("b", window.GetSelectedItems().Single().GetLabel())
-                Assert.Same(window.GetSelectedItems()(0), window.FindSelectedItem())
-                Grid(window).Focus()
-            End Sub)
+        Dim check = Sub()
+                        Assert.Equal("b", window.GetSelectedItems().Single().GetLabel())
+                        Assert.Same(window.GetSelectedItems()(0), window.FindSelectedItem())
+                    End Sub
+        Run(check)
+        ' Clear only sets the focus: the tree and its selection stay.
         send({HelpWindow.PresenterCommand.Clear})
-        Run(Sub() Assert.True(Grid(window).HasFocus))
+        Run(check)
     End Sub
 
     <Fact>
