@@ -3,7 +3,7 @@ Imports Eto.Forms
 Imports App.Controls
 
 Namespace SeldeBex
-Module Program
+Public Module Program
     ''' <summary>
     ''' Starts the formula writer. Files named on the command line are read and handed to it as
     ''' its OpenFiles message.
@@ -14,12 +14,19 @@ Module Program
         MvvcBindings.Initialize()
         If app.Platform.IsGtk Then GtkNativeBridge.Attach()
         Dim form As New FormFormulaWriter()
+        PostFiles(args)
+        app.Run(form)
+    End Sub
+
+    ''' <summary>
+    ''' Reads the files and posts their lines to the formula writer as one OpenFiles message.
+    ''' </summary>
+    Public Sub PostFiles(paths As String())
         Dim lines As New List(Of String)
-        For Each path In args
+        For Each path In paths
             lines.AddRange(File.ReadAllLines(path))
         Next
-        If args.Length > 0 Then EventRaiser.Post(Of EventArgsType)({EventArgsType.StatusKind.OpenFiles, lines.ToArray()})
-        app.Run(form)
+        If paths.Length > 0 Then EventRaiser.Post(Of EventArgsType)({EventArgsType.StatusKind.OpenFiles, lines.ToArray()})
     End Sub
 End Module
 End Namespace

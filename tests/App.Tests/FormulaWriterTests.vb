@@ -1,13 +1,270 @@
+Imports System.IO
+Imports __n5feceb66ffc86f38d952786c
+
 Public Class FormulaWriterTests
+    Private Shared shownForm As FormFormulaWriter
+
+    ' The registered formula writer, shown as the main form as the program runs it; never closed.
+    Private Shared Function Form() As FormFormulaWriter
+        If shownForm Is Nothing Then
+            shownForm = Run(Function() If(ViewForm.AllInstances().OfType(Of FormFormulaWriter)().FirstOrDefault(), New FormFormulaWriter()))
+            Run(Sub()
+                    Application.Instance.MainForm = shownForm
+                    shownForm.Show()
+                End Sub)
+            Wait(500)
+        End If
+        Return shownForm
+    End Function
+
+    Private Shared Function Ed(name As String) As RichTextEditor
+        Return FieldOf(Of RichTextEditor)(Form(), "Text_" & name)
+    End Function
+
+    Private Shared Function Current() As RichTextEditor
+        Return Run(Function() Form().qt.__n8e420e6f1e821cf567e2ab18())
+    End Function
+
+    Private Shared Sub Click(menu As String, entry As String)
+        Dim f = Form()
+        Run(Sub() CType(f.Menu.Items.First(Function(i) i.Text.Replace("&", "") = menu), ButtonMenuItem).Items.First(Function(i) i.Text = entry).PerformClick())
+    End Sub
+
+    Private Shared Function TextOf(editor As RichTextEditor) As String
+        Return Run(Function() editor.Text)
+    End Function
+
     <Fact>
-    Public Sub MainWindowHoldsThreeEditorsAndMenuBar()
+    Public Sub WindowHasEditorsToolbarRowsAndMenuBar()
+        Dim f = Form()
         Run(Sub()
-                Dim form As New FormFormulaWriter()
-                Assert.NotNull(FieldOf(Of RichTextEditor)(form, "Text_Input"))
-                Assert.NotNull(FieldOf(Of RichTextEditor)(form, "Text_Output"))
-                Assert.NotNull(FieldOf(Of RichTextEditor)(form, "Text_Result"))
-                Assert.Equal(9, form.Menu.Items.Count)
-                Assert.Contains(form.Menu.Items, Function(item) TypeOf item Is ActionMenu)
+                Assert.All({"Input", "Output", "Result"}, Sub(n) Assert.NotNull(Ed(n)))
+                Dim rows = {"Normalization", "Substitution", "Multi_Substitution"}.Select(Function(n) FieldOf(Of StackLayout)(f, "Row_ToolBars_" & n).Items.Select(Function(i) i.Control).OfType(Of StyledButton)().ToArray()).ToArray()
+                Assert.Equal({3, 3, 2}, rows.Select(Function(r) r.Length))
+                Assert.Contains(f.Menu.Items, Function(i) TypeOf i Is ActionMenu)
+                Ed("Result").Text = ""
+                f.qt.__na55547628cbe661056833dd1(Ed("Result"))
+                rows(2)(1).PerformClick()
+                Assert.Equal(CStr(KeyCommands.Command8()), Ed("Result").Text)
             End Sub)
+        Click("Palette", "Open palette")
+        Wait(300)
+        Run(Sub()
+                Dim palette = ViewForm.AllInstances().OfType(Of PaletteWindow)().Single()
+                Assert.True(palette.Visible)
+                palette.HideForm()
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub FileOpenReadsTheChosenFileOnYesOnly()
+        Dim path = IO.Path.GetTempFileName()
+        File.WriteAllText(path, "from file")
+        For Each answer In {Gtk.ResponseType.No, Gtk.ResponseType.Yes}
+            Run(Sub() Ed("Input").Text = "before")
+            AnswerNextDialog(Of Gtk.FileChooserDialog)(Gtk.ResponseType.Ok, Sub(d)
+                                                                                 d.SetFilename(path)
+                                                                                 While d.Filename <> path ' the chooser selects the file asynchronously
+                                                                                     Gtk.Application.RunIteration(False)
+                                                                                 End While
+                                                                             End Sub)
+            AnswerNextDialog(Of Gtk.MessageDialog)(answer)
+            Click("File", "Open…")
+            Wait(500)
+            Assert.Equal(If(answer = Gtk.ResponseType.Yes, "from file", "before"), TextOf(Ed("Input")))
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub FileSaveWritesTheInput()
+        Dim dir = Directory.CreateTempSubdirectory().FullName
+        Run(Sub() Ed("Input").Text = "to save")
+        AnswerNextDialog(Of Gtk.FileChooserDialog)(Gtk.ResponseType.Ok, Sub(d)
+                                                                             d.SetCurrentFolder(dir)
+                                                                             d.CurrentName = "saved.txt"
+                                                                         End Sub)
+        Click("File", "Save input…")
+        Assert.Equal("to save", File.ReadAllText(Path.Combine(dir, "saved.txt")))
+    End Sub
+
+    <Fact>
+    Public Sub PasteIntoOutputAndResultReplacesMarkers()
+        Dim marked = $"a {EncodedStrings.DecodeString080} b {EncodedStrings.DecodeString082}"
+        Dim expected = $"a {EncodedStrings.DecodeString081} b {EncodedStrings.DecodeString083}"
+        For Each name In {"Output", "Result"}
+            Run(Sub() Clipboard2.SetClipboardText(marked))
+            Click("Paste", "Paste into " & name.ToLower())
+            Assert.Equal(expected, TextOf(Ed(name)))
+            Run(Sub()
+                    Ed(name).Text = "kept"
+                    Clipboard.Instance.Clear()
+                End Sub)
+            Click("Paste", "Paste into " & name.ToLower())
+            Assert.Equal("kept", TextOf(Ed(name)))
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub EditCommandsActOnTheFocusedEditor()
+        Dim input = Ed("Input"), output = Ed("Output")
+        Run(Sub()
+                input.Text = "in"
+                output.Focus()
+            End Sub)
+        Wait(200)
+        Run(Sub()
+                output.Text = "abc def"
+                Assert.Same(output, Current())
+                output.SetSelection(0, 3)
+                Click("Edit", "Copy")
+                Assert.Equal("abc", Clipboard2.GetClipboardText())
+                Click("Edit", "Cut")
+                output.SetSelection(4, 0)
+                Click("Edit", "Paste")
+                output.SetSelection(0, 1)
+                Click("Edit", "Delete")
+                Click("Edit", "Undo in input")
+                Assert.Equal("defabc", output.Text)
+                input.Focus()
+            End Sub)
+        Wait(300)
+        Assert.Equal("in", TextOf(input))
+        For Each value In {"one", "two"}
+            Run(Sub() input.Text = value)
+            Wait(400)
+        Next
+        Click("Edit", "Undo in input")
+        Wait(500)
+        Assert.Equal("one", TextOf(input))
+        Click("Edit", "Redo in input")
+        Wait(500)
+        Assert.Equal("two", TextOf(input))
+    End Sub
+
+    <Fact>
+    Public Sub TextSizeStepsNeutralBiggerSmallerNeutral()
+        Dim output = Ed("Output"), result = Ed("Result")
+        For Each mode In {FontSettings.EditorMode.Bigger, FontSettings.EditorMode.Smaller, FontSettings.EditorMode.Neutral}
+            Click("Text", "Next text size of output and result")
+            Run(Sub()
+                    Assert.Equal(mode, output.GetTextSize())
+                    Assert.Equal(mode, result.GetTextSize())
+                End Sub)
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub ExamplesFillTheInput()
+        Dim examples = {EventArgsType.__n7572920c2479d86b55ed3d99(), EventArgsType.__n7b3b5ae16aef469d9bbc1dc3(), EventArgsType.__n2c5e31faaa6afefc38aeb875()}
+        For i = 1 To 3
+            Click("Examples", $"Example {i} into input")
+            Assert.Equal(String.Join(Environment.NewLine, examples(i - 1)), TextOf(Ed("Input")))
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub HelpEntriesHandTheirAddressToTheLauncher()
+        Dim log = Path.Combine(Directory.CreateTempSubdirectory().FullName, "open.log")
+        Environment.SetEnvironmentVariable("XDG_OPEN_LOG", log)
+        For Each entry In {"Help page", "Examples page", "Release notes page"}
+            Click("Help", entry)
+        Next
+        For i = 1 To 50
+            If File.Exists(log) AndAlso File.ReadAllLines(log).Length = 3 Then Exit For
+            Threading.Thread.Sleep(100)
+        Next
+        Assert.Equal({EncodedStrings.DecodeText080(), EncodedStrings.DecodeText081(), EncodedStrings.DecodeText082()}, File.ReadAllLines(log).Order())
+    End Sub
+
+    <Fact>
+    Public Sub AboutShowsAppInfo()
+        Dim shown As String() = Nothing
+        AnswerNextDialog(Of Gtk.AboutDialog)(Gtk.ResponseType.Close, Sub(d) shown = {d.Version, d.Comments, d.Copyright, d.Authors(0)})
+        Click("About", "About…")
+        Wait(800)
+        Assert.Equal({AppInfo.__nfeded4beb3111c85686fc794, AppInfo.__n63c094373a4b57e1d7c51a7a, AppInfo.__n3fa3454d96333fde8d620741, EncodedStrings.DecodeText083()}, shown)
+        Assert.All(shown, Sub(s) Assert.False(String.IsNullOrEmpty(s)))
+    End Sub
+
+    <Fact>
+    Public Sub MessagesReachTheForm()
+        Dim input = Ed("Input")
+        EventRaiser.Post(Of EventArgsType)({EventArgsType.StatusKind.CopyText, "copied"})
+        EventRaiser.Post(Of EventArgsType)({EventArgsType.StatusKind.OpenFiles, New String() {"a", "b"}})
+        EventRaiser.Post(Of EventArgsType)({EventArgsType.StatusKind.StateChanged, "ignored"})
+        Wait(300)
+        Assert.Equal("copied", Run(Function() Clipboard2.GetClipboardText()))
+        Assert.Equal("a" & Environment.NewLine & "b", TextOf(input))
+        Dim about = False
+        AnswerNextDialog(Of Gtk.AboutDialog)(Gtk.ResponseType.Close, Sub(d) about = True)
+        EventRaiser.Post(Of EventArgsType)({EventArgsType.StatusKind.ShowAbout, Form()})
+        Wait(800)
+        Assert.True(about)
+        Dim path = IO.Path.GetTempFileName()
+        File.WriteAllLines(path, {"l1", "l2"})
+        Program.PostFiles({path})
+        Wait(300)
+        Assert.Equal("l1" & Environment.NewLine & "l2", TextOf(input))
+    End Sub
+
+    <Fact>
+    Public Sub CommandFunctionAnswersItsKindsOnly()
+        Dim model = Form().qt
+        Run(Sub()
+                Assert.Equal(EncodedStrings.DecodeText079(), model.Raise(EventArgsType.CommandKind.GetCaption, Nothing))
+                Assert.Equal(True, model.Raise(EventArgsType.CommandKind.InitNative, Nothing))
+                Assert.Equal(True, model.Raise(EventArgsType.CommandKind.InitCursors, Nothing))
+                Assert.Throws(Of ArgumentException)(Function() model.Raise(FontSettings.EditorState.Example1, Nothing))
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub WindowMenuFollowsItsSetting()
+        Dim f = Form()
+        Dim window = FieldOf(Of MenuItem)(f, "MyWindow")
+        Dim openMenu = Sub()
+                           Run(Sub()
+                                   Dim submenu = CType(CType(f.Menu.Items(0), SubMenuItem).ControlObject, Gtk.MenuItem).Submenu
+                                   submenu.Show()
+                                   submenu.Hide()
+                               End Sub)
+                       End Sub
+        Try
+            FontSettings.__n3e1a257e7e23659de3218478 = True
+            openMenu()
+            openMenu()
+            Run(Sub() Assert.Equal(9, f.Menu.Items.IndexOf(window)))
+            Run(Sub() Assert.Equal(10, f.Menu.Items.Count))
+            FontSettings.__n3e1a257e7e23659de3218478 = False
+            openMenu()
+            Run(Sub() Assert.DoesNotContain(window, f.Menu.Items))
+        Finally
+            FontSettings.__n3e1a257e7e23659de3218478 = True
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub NotificationsAndRefreshActOnTheForm()
+        Dim f = Form(), model = Form().qt
+        Dim input = Ed("Input"), output = Ed("Output"), result = Ed("Result")
+        Dim captions = {"Normalization", "Substitution", "Multi_Substitution"}.SelectMany(Function(n) Run(Function() FieldOf(Of StackLayout)(f, "Row_ToolBars_" & n).Items.Select(Function(i) CType(i.Control, StyledButton).GetCaption()).ToArray()))
+        Assert.Equal({KeyCommands.Command1(), KeyCommands.Command2(), KeyCommands.Command3(), KeyCommands.Command4(), KeyCommands.Command5(), KeyCommands.Command6(), KeyCommands.Command7(), KeyCommands.Command8()}, captions)
+        Run(Sub() output.Focus())
+        Wait(200)
+        Run(Sub()
+                model.__na55547628cbe661056833dd1(result)
+                output.Text = "changed"
+                Assert.Same(output, Current())
+                model.__na55547628cbe661056833dd1(result)
+                output.CaretIndex = 2
+                Assert.Same(output, Current())
+                f.Title = "t"
+                input.Text = "edited"
+                Assert.Equal("t *", f.Title)
+                model.__na55547628cbe661056833dd1(result)
+                f.NotifyEditorRefreshed()
+            End Sub)
+        Wait(200)
+        Assert.True(Run(Function() result.HasFocus))
     End Sub
 End Class

@@ -72,10 +72,10 @@ Public Class EventArgsType
     End Sub
 
     ''' <summary>
-    ''' The caret moved: the view sets its cursors.
+    ''' The caret moved: it moves in the editor the user is in, which becomes the current one.
     ''' </summary>
     Public Sub m()
-        Raise(CommandKind.InitCursors, Nothing)
+        l()
     End Sub
 
     ''' <summary>
@@ -86,17 +86,17 @@ Public Class EventArgsType
     End Sub
 
     ''' <summary>
-    ''' The editors were refreshed: the view sets up its native controls.
+    ''' The editors were refreshed: the current editor takes the keyboard focus.
     ''' </summary>
     Public Sub __n55112ca377cb9d32aedcf686()
-        Raise(CommandKind.InitNative, Nothing)
+        focusedEditor?.Focus()
     End Sub
 
     ''' <summary>
-    ''' An editor was left: the view is initialised for the next one.
+    ''' An editor was left: once the focus has moved on, the editor that has it becomes current.
     ''' </summary>
     Public Sub __n73ca9c97d3f5b0ce42b8737e()
-        Raise(CommandKind.Initialize, Nothing)
+        Eto.Forms.Application.Instance.AsyncInvoke(AddressOf l)
     End Sub
 
     ''' <summary>
