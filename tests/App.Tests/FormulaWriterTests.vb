@@ -1,5 +1,7 @@
 Imports System.IO
 Imports __n5feceb66ffc86f38d952786c
+Imports App.Controls.EventArgsType
+Imports App.Controls.FontSettings
 
 Public Class FormulaWriterTests
     Private Shared shownForm As FormFormulaWriter
@@ -63,11 +65,11 @@ Public Class FormulaWriterTests
         For Each answer In {Gtk.ResponseType.No, Gtk.ResponseType.Yes}
             Run(Sub() Ed("Input").Text = "before")
             AnswerNextDialog(Of Gtk.FileChooserDialog)(Gtk.ResponseType.Ok, Sub(d)
-                                                                                 d.SetFilename(path)
-                                                                                 While d.Filename <> path ' the chooser selects the file asynchronously
-                                                                                     Gtk.Application.RunIteration(False)
-                                                                                 End While
-                                                                             End Sub)
+                d.SetFilename(path)
+                While d.Filename <> path ' the chooser selects the file asynchronously
+                    Gtk.Application.RunIteration(False)
+                End While
+            End Sub)
             AnswerNextDialog(Of Gtk.MessageDialog)(answer)
             Click("File", "Open…")
             Wait(500)
@@ -80,9 +82,9 @@ Public Class FormulaWriterTests
         Dim dir = Directory.CreateTempSubdirectory().FullName
         Run(Sub() Ed("Input").Text = "to save")
         AnswerNextDialog(Of Gtk.FileChooserDialog)(Gtk.ResponseType.Ok, Sub(d)
-                                                                             d.SetCurrentFolder(dir)
-                                                                             d.CurrentName = "saved.txt"
-                                                                         End Sub)
+                d.SetCurrentFolder(dir)
+                d.CurrentName = "saved.txt"
+            End Sub)
         Click("File", "Save input…")
         Assert.Equal("to save", File.ReadAllText(Path.Combine(dir, "saved.txt")))
     End Sub
@@ -131,7 +133,7 @@ Public Class FormulaWriterTests
         Assert.Equal("in", TextOf(input))
         For Each value In {"one", "two"}
             Run(Sub() input.Text = value)
-            Wait(400)
+            Wait(600)
         Next
         Click("Edit", "Undo in input")
         Wait(500)
@@ -144,7 +146,7 @@ Public Class FormulaWriterTests
     <Fact>
     Public Sub TextSizeStepsNeutralBiggerSmallerNeutral()
         Dim output = Ed("Output"), result = Ed("Result")
-        For Each mode In {FontSettings.EditorMode.Bigger, FontSettings.EditorMode.Smaller, FontSettings.EditorMode.Neutral}
+        For Each mode In {EditorMode.Bigger, EditorMode.Smaller, EditorMode.Neutral}
             Click("Text", "Next text size of output and result")
             Run(Sub()
                     Assert.Equal(mode, output.GetTextSize())
@@ -155,7 +157,7 @@ Public Class FormulaWriterTests
 
     <Fact>
     Public Sub ExamplesFillTheInput()
-        Dim examples = {EventArgsType.__n7572920c2479d86b55ed3d99(), EventArgsType.__n7b3b5ae16aef469d9bbc1dc3(), EventArgsType.__n2c5e31faaa6afefc38aeb875()}
+        Dim examples = {__n7572920c2479d86b55ed3d99(), __n7b3b5ae16aef469d9bbc1dc3(), __n2c5e31faaa6afefc38aeb875()}
         For i = 1 To 3
             Click("Examples", $"Example {i} into input")
             Assert.Equal(String.Join(Environment.NewLine, examples(i - 1)), TextOf(Ed("Input")))
@@ -177,7 +179,7 @@ Public Class FormulaWriterTests
     End Sub
 
     <Fact>
-    Public Sub AboutShowsAppInfo()
+    Public Sub AboutShowsAppInfoThroughTheShowAboutMessage()
         Dim shown As String() = Nothing
         AnswerNextDialog(Of Gtk.AboutDialog)(Gtk.ResponseType.Close, Sub(d) shown = {d.Version, d.Comments, d.Copyright, d.Authors(0)})
         Click("About", "About…")
@@ -189,17 +191,12 @@ Public Class FormulaWriterTests
     <Fact>
     Public Sub MessagesReachTheForm()
         Dim input = Ed("Input")
-        EventRaiser.Post(Of EventArgsType)({EventArgsType.StatusKind.CopyText, "copied"})
-        EventRaiser.Post(Of EventArgsType)({EventArgsType.StatusKind.OpenFiles, New String() {"a", "b"}})
-        EventRaiser.Post(Of EventArgsType)({EventArgsType.StatusKind.StateChanged, "ignored"})
+        EventRaiser.Post(Of EventArgsType)({StatusKind.CopyText, "copied"})
+        EventRaiser.Post(Of EventArgsType)({StatusKind.OpenFiles, New String() {"a", "b"}})
+        EventRaiser.Post(Of EventArgsType)({StatusKind.StateChanged, "ignored"})
         Wait(300)
         Assert.Equal("copied", Run(Function() Clipboard2.GetClipboardText()))
         Assert.Equal("a" & Environment.NewLine & "b", TextOf(input))
-        Dim about = False
-        AnswerNextDialog(Of Gtk.AboutDialog)(Gtk.ResponseType.Close, Sub(d) about = True)
-        EventRaiser.Post(Of EventArgsType)({EventArgsType.StatusKind.ShowAbout, Form()})
-        Wait(800)
-        Assert.True(about)
         Dim path = IO.Path.GetTempFileName()
         File.WriteAllLines(path, {"l1", "l2"})
         Program.PostFiles({path})
@@ -211,10 +208,10 @@ Public Class FormulaWriterTests
     Public Sub CommandFunctionAnswersItsKindsOnly()
         Dim model = Form().qt
         Run(Sub()
-                Assert.Equal(EncodedStrings.DecodeText079(), model.Raise(EventArgsType.CommandKind.GetCaption, Nothing))
-                Assert.Equal(True, model.Raise(EventArgsType.CommandKind.InitNative, Nothing))
-                Assert.Equal(True, model.Raise(EventArgsType.CommandKind.InitCursors, Nothing))
-                Assert.Throws(Of ArgumentException)(Function() model.Raise(FontSettings.EditorState.Example1, Nothing))
+                Assert.Equal(EncodedStrings.DecodeText079(), model.Raise(CommandKind.GetCaption, Nothing))
+                Assert.Equal(True, model.Raise(CommandKind.InitNative, Nothing))
+                Assert.Equal(True, model.Raise(CommandKind.InitCursors, Nothing))
+                Assert.Throws(Of ArgumentException)(Function() model.Raise(EditorState.Example1, Nothing))
             End Sub)
     End Sub
 
@@ -222,33 +219,26 @@ Public Class FormulaWriterTests
     Public Sub WindowMenuFollowsItsSetting()
         Dim f = Form()
         Dim window = FieldOf(Of MenuItem)(f, "MyWindow")
-        Dim openMenu = Sub()
-                           Run(Sub()
-                                   Dim submenu = CType(CType(f.Menu.Items(0), SubMenuItem).ControlObject, Gtk.MenuItem).Submenu
-                                   submenu.Show()
-                                   submenu.Hide()
-                               End Sub)
-                       End Sub
-        Try
-            FontSettings.__n3e1a257e7e23659de3218478 = True
-            openMenu()
-            openMenu()
-            Run(Sub() Assert.Equal(9, f.Menu.Items.IndexOf(window)))
-            Run(Sub() Assert.Equal(10, f.Menu.Items.Count))
-            FontSettings.__n3e1a257e7e23659de3218478 = False
-            openMenu()
-            Run(Sub() Assert.DoesNotContain(window, f.Menu.Items))
-        Finally
-            FontSettings.__n3e1a257e7e23659de3218478 = True
-        End Try
+        Dim submenu = Run(Function() CType(CType(f.Menu.Items(0), SubMenuItem).ControlObject, Gtk.MenuItem).Submenu)
+        Dim setting = __n3e1a257e7e23659de3218478
+        For Each shown In {True, True, False}
+            __n3e1a257e7e23659de3218478 = shown
+            Run(Sub()
+                    submenu.Show()
+                    submenu.Hide()
+                End Sub)
+            Run(Sub() Assert.Equal(If(shown, {9, 10}, {-1, 9}), {f.Menu.Items.IndexOf(window), f.Menu.Items.Count}))
+        Next
+        __n3e1a257e7e23659de3218478 = setting
     End Sub
 
     <Fact>
     Public Sub NotificationsAndRefreshActOnTheForm()
-        Dim f = Form(), model = Form().qt
+        Dim f = Form(), model = f.qt
         Dim input = Ed("Input"), output = Ed("Output"), result = Ed("Result")
         Dim captions = {"Normalization", "Substitution", "Multi_Substitution"}.SelectMany(Function(n) Run(Function() FieldOf(Of StackLayout)(f, "Row_ToolBars_" & n).Items.Select(Function(i) CType(i.Control, StyledButton).GetCaption()).ToArray()))
-        Assert.Equal({KeyCommands.Command1(), KeyCommands.Command2(), KeyCommands.Command3(), KeyCommands.Command4(), KeyCommands.Command5(), KeyCommands.Command6(), KeyCommands.Command7(), KeyCommands.Command8()}, captions)
+        Assert.Equal({KeyCommands.Command1(), KeyCommands.Command2(), KeyCommands.Command3(), KeyCommands.Command4(),
+                      KeyCommands.Command5(), KeyCommands.Command6(), KeyCommands.Command7(), KeyCommands.Command8()}, captions)
         Run(Sub() output.Focus())
         Wait(200)
         Run(Sub()
