@@ -30,6 +30,8 @@ Partial Public Class PaletteWindow
         Next
         _Layout.Padding = 5
         _Layout.Spacing = New Size(5, 5)
+        ' The empty last cell takes the spare width, so the tiles keep their size.
+        sources.Add(Nothing)
         _Layout.AddSeparateRow(sources.ToArray())
         _Layout.BeginVertical(spacing:=New Size(2, 2))
         For row = 0 To GridRows - 1
@@ -39,6 +41,7 @@ Partial Public Class PaletteWindow
                 _viewModel.Tiles.Add(tile)
                 tiles.Add(tile)
             Next
+            tiles.Add(Nothing)
             _Layout.AddRow(tiles.ToArray())
         Next
         _Layout.EndVertical()
