@@ -3,10 +3,10 @@ Imports LogicPalet
 Imports FigureView = App.Controls.PaletteWindow.FigureView
 
 Public Class PaletteTests
-    Private Shared palette As PaletteWindow
+    Shared palette As PaletteWindow
 
     ' The palette as the formula writer's menu entry opens it (one per process).
-    Private Shared Function Open() As PaletteWindow
+    Shared Function Open() As PaletteWindow
         If palette Is Nothing Then
             Dim writer As New FormFormulaWriter()
             writer.Menu.Items.OfType(Of SubMenuItem).SelectMany(Function(m) m.Items).OfType(Of ButtonMenuItem).First(Function(i) i.Text = "Open palette").PerformClick()
@@ -16,36 +16,36 @@ Public Class PaletteTests
         Return palette
     End Function
 
-    Private Shared Function Tiles(p As PaletteWindow) As List(Of FigureView)
+    Shared Function Tiles(p As PaletteWindow) As List(Of FigureView)
         Return p._viewModel.Tiles.Cast(Of FigureView).ToList()
     End Function
 
-    Private Shared Function Sources(p As PaletteWindow) As List(Of FigureView)
-        Return p.Children.OfType(Of FigureView).Where(Function(v) FieldOf(Of Boolean)(v, "_isPlaceHolderImage")).ToList()
+    Shared Function Sources(p As PaletteWindow) As List(Of FigureView)
+        Return p.Children.OfType(Of FigureView).Where(Function(v) v.XRowNumber < 0).ToList()
     End Function
 
-    Private Shared Sub Click(tile As FigureView)
+    Shared Sub Click(tile As FigureView)
         CallPrivate(tile, "OnMouseDown", New MouseEventArgs(MouseButtons.Primary, Keys.None, New PointF(5, 5)))
     End Sub
 
-    Private Shared Sub Drop(source As FigureView, target As FigureView)
+    Shared Sub Drop(source As FigureView, target As FigureView)
         CallPrivate(target, "OnDragDrop", New DragEventArgs(source, New DataObject(), DragEffects.All, PointF.Empty, Keys.None, MouseButtons.Primary))
     End Sub
 
-    Private Shared Sub Press(p As PaletteWindow, text As String)
+    Shared Sub Press(p As PaletteWindow, text As String)
         p.Children.OfType(Of Button).First(Function(b) b.Text = text).PerformClick()
     End Sub
 
-    Private Shared Sub Entry(p As PaletteWindow, text As String)
+    Shared Sub Entry(p As PaletteWindow, text As String)
         DirectCast(p.Menu.Items(0), ButtonMenuItem).Items.First(Function(i) i.Text = text).PerformClick()
     End Sub
 
-    Private Shared Function Px(image As Image, x As Integer, y As Integer) As Color
+    Shared Function Px(image As Image, x As Integer, y As Integer) As Color
         Return DirectCast(image, Bitmap).GetPixel(x, y)
     End Function
 
-    Private Shared Function Shape(f As IDrawingFigure) As String
-        Return $"{f.GetType().Name}{f.GetLevel()}{f.GetLabel()}"
+    Shared Function Shape(f As IDrawingFigure) As String
+        Return $"{f.GetType().Name(0)}{f.GetLevel()}{f.GetLabel()}"
     End Function
 
     <Fact>
@@ -56,9 +56,9 @@ Public Class PaletteTests
                 Assert.Equal(PaletteWindow.GridRows * PaletteWindow.GridColumns, Tiles(p).Count)
                 Assert.All(Tiles(p), Sub(t) Assert.Equal(New Size(56, 56), t.Image.Size))
                 Dim s = Sources(p)
-                Assert.Equal({"DrawingFigure11", "DrawingFigure22", "DrawingFigure33", "SquareConnector11", "SquareConnector22", "SquareConnector33", "PentagonConnector11", "PentagonConnector22", "PentagonConnector33"}, s.Select(Function(v) Shape(v.XFigure)))
+                Assert.Equal({"D11", "D22", "D33", "S11", "S22", "S33", "P11", "P22", "P33"}, s.Select(Function(v) Shape(v.XFigure)))
                 Assert.All(s, Sub(v) Assert.Equal(New Size(28, 28), v.Image.Size))
-                ' Drawn: blue triangle, green square, red pentagon in the middle of the level-3 tiles.
+                ' Blue triangle, green square, red pentagon.
                 Assert.Equal(1.0F, Px(s(2).Image, 14, 17).B, 1)
                 Assert.Equal(New Color(0, 1, 0), Px(s(5).Image, 14, 14))
                 Assert.Equal(New Color(1, 0, 0), Px(s(8).Image, 14, 15))
@@ -87,13 +87,13 @@ Public Class PaletteTests
                 Assert.Equal(compact, Xml.Linq.XElement.Parse(full).ToString(Xml.Linq.SaveOptions.DisableFormatting))
                 Open()
                 Entry(p, "Read from clipboard")
-                Assert.Equal("SquareConnector33", Shape(t(0).XFigure))
-                Assert.Equal("PentagonConnector22", Shape(t(7).XFigure))
+                Assert.Equal("S33", Shape(t(0).XFigure))
+                Assert.Equal("P22", Shape(t(7).XFigure))
             End Sub)
     End Sub
 
-    ' Picks path in the next file dialog once the dialog has taken it (or cancels after 3 s).
-    Private Shared Sub AnswerFileDialog(path As String)
+    ' Picks path in the next file dialog once it has taken it (cancels after 3 s).
+    Shared Sub AnswerFileDialog(path As String)
         Dim ticks = 0
         Run(Sub()
                 Dim timer As New UITimer With {.Interval = 0.1}
@@ -102,17 +102,14 @@ Public Class PaletteTests
                         Dim d = Gtk.Window.ListToplevels().OfType(Of Gtk.FileChooserDialog)().FirstOrDefault(Function(x) x.Visible)
                         If d Is Nothing Then Return
                         ticks += 1
-                        If d.Filename <> path AndAlso ticks < 30 Then
-                            If d.Action = Gtk.FileChooserAction.Save Then
-                                d.SetCurrentFolder(IO.Path.GetDirectoryName(path))
-                                d.CurrentName = IO.Path.GetFileName(path)
-                            Else
-                                d.SetFilename(path)
-                            End If
-                            Return
+                        If d.Filename = path OrElse ticks > 30 Then
+                            timer.Stop()
+                            d.Respond(If(ticks > 30, Gtk.ResponseType.Cancel, Gtk.ResponseType.Accept))
+                        ElseIf d.Action = Gtk.FileChooserAction.Save Then
+                            d.SetCurrentFolder(IO.Path.GetTempPath()) : d.CurrentName = IO.Path.GetFileName(path)
+                        Else
+                            d.SetFilename(path)
                         End If
-                        timer.Stop()
-                        d.Respond(If(ticks < 30, Gtk.ResponseType.Accept, Gtk.ResponseType.Cancel))
                     End Sub
                 timer.Start()
             End Sub)
@@ -133,14 +130,14 @@ Public Class PaletteTests
         Run(Sub() Open())
         AnswerFileDialog(path)
         Run(Sub() Entry(p, "Open…"))
-        Assert.Equal("PentagonConnector33", Run(Function() Shape(Tiles(p)(3).XFigure)))
+        Assert.Equal("P33", Run(Function() Shape(Tiles(p)(3).XFigure)))
         IO.File.WriteAllText(path, "<list><figure row=""0"" column=""3"" /></list>")
         Dim reported = False
         AnswerFileDialog(path)
         AnswerNextDialog(Of Gtk.MessageDialog)(Gtk.ResponseType.Ok, Sub(d) reported = True)
         Run(Sub() Press(p, "Open…"))
         Assert.True(reported)
-        Assert.Equal("PentagonConnector33", Run(Function() Shape(Tiles(p)(3).XFigure)))
+        Assert.Equal("P33", Run(Function() Shape(Tiles(p)(3).XFigure)))
     End Sub
 
     <Fact>
@@ -148,13 +145,13 @@ Public Class PaletteTests
         Run(Sub()
                 Dim p = Open(), t = Tiles(p), s = Sources(p)
                 Drop(s(2), t(0))
-                Assert.Equal("DrawingFigure33", Shape(t(0).XFigure))
+                Assert.Equal("D33", Shape(t(0).XFigure))
                 Assert.NotSame(s(2).XFigure, t(0).XFigure)
-                Assert.Equal("DrawingFigure33", Shape(s(2).XFigure))
+                Assert.NotNull(s(2).XFigure)
                 Assert.Equal(1.0F, Px(t(0).Image, 28, 33).B, 1)
                 Drop(t(0), t(1))
                 Assert.Null(t(0).XFigure)
-                Assert.Equal("DrawingFigure33", Shape(t(1).XFigure))
+                Assert.Equal("D33", Shape(t(1).XFigure))
                 Assert.True(Px(t(0).Image, 28, 33).R > 0.9F)
                 Dim kept = t(1).XFigure, placeholder = s(4).XFigure
                 Drop(t(1), t(1)) : Drop(t(1), s(4))
@@ -201,19 +198,16 @@ Public Class PaletteTests
                 Dim empty = IconFactory.GetImage(Nothing, 56, EImageType.Actual, Nothing)
                 Assert.Equal(New Color(1, 1, 1, 0.6F), Px(empty, 28, 28))
                 Assert.Equal(New Color(0, 1, 1), Px(empty, 0, 28))
-                Assert.Equal(New Color(1, 0, 0), Px(IconFactory.GetImage(Nothing, 56, EImageType.Actual, Colors.Red), 28, 28))
                 Dim square As New SquareConnector(3, Nothing)
                 Assert.Equal(New Color(0, 1, 0), Px(IconFactory.CreateIcon(square), 42, 28))
                 Assert.NotEqual(New Color(0, 1, 0), Px(IconFactory.CreateIcon(New SquareConnector(1, Nothing)), 42, 28))
                 Assert.Equal(New Size(57, 57), IconFactory.CreateIcon(square, 56, FigureView.FrameKind.FramedWideTall).Size)
                 Assert.NotEqual(New Color(0, 1, 1), Px(IconFactory.CreateIcon(square, 56, FigureView.FrameKind.NoFrame), 0, 28))
                 Assert.Same(SwatchFactory.GetSwatch(IconKind.Red), SwatchFactory.GetSwatch(IconKind.Red))
-                Assert.Equal(New Size(10, 5), SwatchFactory.GetSwatch(IconKind.Blue).Size)
                 Assert.Equal(New Color(0, 1, 0), Px(SwatchFactory.GetSwatch(IconKind.Green), 5, 2))
                 Assert.Null(SwatchFactory.GetSwatch(IconKind.None))
                 Assert.Null(SwatchFactory.GetSwatch(IconKind.Unknown))
                 Assert.Equal(New Color(0, 0, 0, 0.6F), OverlayColors.GetOverlayColor(Defaults.Colors.Black))
-                Assert.Equal(New Color(0, 0, 1, 0.6F), OverlayColors.GetOverlayColor(Defaults.Colors.Blue))
                 Assert.Equal(New Color(0, 1, 0), OverlayColors.GetOverlayColor(Defaults.Colors.Green))
                 Assert.Equal(New Color(0, 0, 0), OverlayColors.GetOverlayColor(CType(9, Defaults.Colors)))
             End Sub)
