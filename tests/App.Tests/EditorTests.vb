@@ -5,11 +5,6 @@ Public Class EditorTests
         CallPrivate(control, name, e)
     End Sub
 
-    ' Posted continuations (the history's delayed reads) can wait long on an idle loop here: wake it often.
-    Private Shared Sub Pump(milliseconds As Integer)
-        For i = 1 To milliseconds \ 25 : Wait(25) : Next
-    End Sub
-
     Private Shared Sub Press(control As Control, key As Keys)
         Raise(control, "OnKeyDown", New KeyEventArgs(key Or Keys.Control Or Keys.Shift, KeyEventType.KeyDown))
     End Sub
@@ -93,15 +88,15 @@ Public Class EditorTests
         Dim form = Run(Function() New FormFormulaWriter())
         Dim input = FieldOf(Of RichTextEditor)(form, "Text_Input")
         Run(Sub() form.Show())
-        Pump(500)
+        Wait(500)
         For Each t In {"one", "one two", "one two three"}
             Run(Sub() input.SetText(t))
-            Pump(800)
+            Wait(800)
         Next
         Dim states As New List(Of String)
         For Each command In {"PasteIntoFormula", "PasteIntoFormula", "PasteIntoFormula", "DeleteFromFormula", "DeleteFromFormula"}
             Run(Sub() CallPrivate(form, command))
-            Pump(300)
+            Wait(300)
             states.Add(Run(Function() input.GetText()))
         Next
         Assert.Equal({"one two", "one", "", "one", "one two"}, states)

@@ -52,7 +52,7 @@ Public Class FormulaWriterTests
         Click("Palette", "Open palette")
         Wait(300)
         Run(Sub()
-                Dim palette = ViewForm.AllInstances().OfType(Of PaletteWindow)().Single()
+                Dim palette = ViewForm.AllInstances().OfType(Of PaletteWindow)().Single(Function(v) v.GetType() Is GetType(PaletteWindow))
                 Assert.True(palette.Visible)
                 palette.HideForm()
             End Sub)
@@ -111,6 +111,7 @@ Public Class FormulaWriterTests
         Dim input = Ed("Input"), output = Ed("Output")
         Run(Sub()
                 input.Text = "in"
+                Form().ShowForm()
                 output.Focus()
             End Sub)
         Wait(200)

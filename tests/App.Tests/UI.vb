@@ -56,9 +56,12 @@ Public Module UI
     ''' Lets the UI loop work (posted messages, timers, delayed history) for a while.
     ''' </summary>
     Public Sub Wait(milliseconds As Integer)
-        Thread.Sleep(milliseconds)
-        Run(Sub()
-            End Sub)
+        ' Posted continuations can wait long on an idle loop here: it is woken every 25 ms.
+        For i = 1 To Math.Max(1, milliseconds \ 25)
+            Thread.Sleep(25)
+            Run(Sub()
+                End Sub)
+        Next
     End Sub
 
     ''' <summary>

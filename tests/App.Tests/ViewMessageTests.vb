@@ -9,7 +9,7 @@ Public Class ViewMessageTests
     End Function
 
     Private Shared Function Registered(Of T As ViewForm)() As T
-        Return ViewForm.AllInstances().OfType(Of T)().SingleOrDefault()
+        Return ViewForm.AllInstances().OfType(Of T)().SingleOrDefault(Function(v) v.GetType() Is GetType(T))
     End Function
 
     <Fact>
