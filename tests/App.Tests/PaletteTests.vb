@@ -205,6 +205,7 @@ Public Class PaletteTests
                 Assert.NotEqual(New Color(0, 1, 1), Px(IconFactory.CreateIcon(square, 56, FigureView.FrameKind.NoFrame), 0, 28))
                 Assert.Same(SwatchFactory.GetSwatch(IconKind.Red), SwatchFactory.GetSwatch(IconKind.Red))
                 Assert.Equal(New Color(0, 1, 0), Px(SwatchFactory.GetSwatch(IconKind.Green), 5, 2))
+                Assert.Equal(New Color(1, 1, 0), Px(SwatchFactory.YellowSwatch, 5, 2))
                 Assert.Null(SwatchFactory.GetSwatch(IconKind.None))
                 Assert.Null(SwatchFactory.GetSwatch(IconKind.Unknown))
                 Assert.Equal(New Color(0, 0, 0, 0.6F), OverlayColors.GetOverlayColor(Defaults.Colors.Black))

@@ -9,7 +9,7 @@ Public Class SwatchFactory
     Public Shared ReadOnly MagentaSwatch As Bitmap = CreateSwatch(1, 0, 1)
     Public Shared ReadOnly BlueSwatch As Bitmap = CreateSwatch(0, 0, 1)
     Public Shared ReadOnly GreenSwatch As Bitmap = CreateSwatch(0, 1, 0)
-    Public Shared ReadOnly YellowSwatch As Bitmap = CreateSwatch(1, 1, 1, 0)
+    Public Shared ReadOnly YellowSwatch As Bitmap = CreateSwatch(1, 1, 0)
 
     ''' <summary>
     ''' Channel values are 0..1, with alpha defaulting to opaque.
