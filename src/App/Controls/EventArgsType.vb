@@ -100,7 +100,7 @@ Public Class EventArgsType
     End Sub
 
     ''' <summary>
-    ''' The input became unsaved: the view's title shows a marker.
+    ''' The input changed since the window opened: the view's title shows a marker.
     ''' </summary>
     Public Sub __nb9c4f48a0403f59578945494()
         Dim form = TryCast(View, Eto.Forms.Window)
