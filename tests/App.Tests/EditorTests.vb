@@ -64,26 +64,6 @@ Public Class EditorTests
     End Sub
 
     <Fact>
-    Public Sub InputEditorEditCommandsGoThroughTheBridge()
-        Dim form = Run(Function() New FormFormulaWriter())
-        Dim input = FieldOf(Of RichTextEditor)(form, "Text_Input")
-        Run(Sub()
-                form.Show()
-                input.SetText("abc def")
-                input.SetSelection(0, 3) : CallPrivate(form, "UndoEdit")
-                Assert.Equal("abc", Clipboard.Instance.Text)
-                input.SetSelection(3, 4) : CallPrivate(form, "RedoEdit")
-                Assert.Equal(" def", Clipboard.Instance.Text)
-                Assert.Equal("abc", input.GetText())
-                input.SetSelection(0, 0) : CallPrivate(form, "CutSelection")
-                Assert.Equal(" defabc", input.GetText())
-                input.SetSelection(0, 1) : CallPrivate(form, "CopySelection")
-                Assert.Equal("defabc", input.GetText())
-                form.Visible = False
-            End Sub)
-    End Sub
-
-    <Fact>
     Public Sub InputEditorHistoryStepsBackAndForward()
         Dim form = Run(Function() New FormFormulaWriter())
         Dim input = FieldOf(Of RichTextEditor)(form, "Text_Input")

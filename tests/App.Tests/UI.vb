@@ -15,6 +15,8 @@ Public Module UI
     Private Sub Start()
         SyncLock gate
             If started Then Return
+            ' The test thread blocks in Invoke while delayed editor work waits for a pool thread.
+            ThreadPool.SetMinThreads(8, 8)
             Dim ready As New ManualResetEventSlim()
             Dim loopThread As New Thread(
                 Sub()
