@@ -64,12 +64,7 @@ Public Class FormulaWriterTests
         File.WriteAllText(path, "from file")
         For Each answer In {Gtk.ResponseType.No, Gtk.ResponseType.Yes}
             Run(Sub() Ed("Input").Text = "before")
-            AnswerNextDialog(Of Gtk.FileChooserDialog)(Gtk.ResponseType.Ok, Sub(d)
-                d.SetFilename(path)
-                While d.Filename <> path ' the chooser selects the file asynchronously
-                    Gtk.Application.RunIteration(False)
-                End While
-            End Sub)
+            AnswerFileDialog(path)
             AnswerNextDialog(Of Gtk.MessageDialog)(answer)
             Click("File", "Open…")
             Wait(500)
@@ -81,10 +76,7 @@ Public Class FormulaWriterTests
     Public Sub FileSaveWritesTheInput()
         Dim dir = Directory.CreateTempSubdirectory().FullName
         Run(Sub() Ed("Input").Text = "to save")
-        AnswerNextDialog(Of Gtk.FileChooserDialog)(Gtk.ResponseType.Ok, Sub(d)
-                d.SetCurrentFolder(dir)
-                d.CurrentName = "saved.txt"
-            End Sub)
+        AnswerFileDialog(Path.Combine(dir, "saved.txt"))
         Click("File", "Save input…")
         Assert.Equal("to save", File.ReadAllText(Path.Combine(dir, "saved.txt")))
     End Sub

@@ -92,29 +92,6 @@ Public Class PaletteTests
             End Sub)
     End Sub
 
-    ' Picks path in the next file dialog once it has taken it (cancels after 3 s).
-    Shared Sub AnswerFileDialog(path As String)
-        Dim ticks = 0
-        Run(Sub()
-                Dim timer As New UITimer With {.Interval = 0.1}
-                AddHandler timer.Elapsed,
-                    Sub()
-                        Dim d = Gtk.Window.ListToplevels().OfType(Of Gtk.FileChooserDialog)().FirstOrDefault(Function(x) x.Visible)
-                        If d Is Nothing Then Return
-                        ticks += 1
-                        If d.Filename = path OrElse ticks > 30 Then
-                            timer.Stop()
-                            d.Respond(If(ticks > 30, Gtk.ResponseType.Cancel, Gtk.ResponseType.Accept))
-                        ElseIf d.Action = Gtk.FileChooserAction.Save Then
-                            d.SetCurrentFolder(IO.Path.GetTempPath()) : d.CurrentName = IO.Path.GetFileName(path)
-                        Else
-                            d.SetFilename(path)
-                        End If
-                    End Sub
-                timer.Start()
-            End Sub)
-    End Sub
-
     <Fact>
     Public Sub SaveWritesXmlAndOpenReadsItBack()
         Dim path = IO.Path.Combine(IO.Path.GetTempPath(), "palette-tests.xml")

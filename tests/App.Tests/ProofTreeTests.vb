@@ -115,11 +115,7 @@ Public Class ProofTreeTests
     Public Sub TreeEntriesExportRebuildRedrawAndOpenThePage()
         Dim window = Open("a|  b|c")
         Dim file = Path.Combine(Path.GetTempPath(), "prooftree-" & Guid.NewGuid().ToString("N") & ".txt")
-        AnswerNextDialog(Of Gtk.FileChooserDialog)(Gtk.ResponseType.Accept,
-            Sub(d)
-                d.SetCurrentFolder(Path.GetDirectoryName(file))
-                d.CurrentName = Path.GetFileName(file)
-            End Sub)
+        AnswerFileDialog(file)
         Use(window, "Export outline…")
         Assert.Equal(String.Join(Environment.NewLine, "a", "  b", "c"), IO.File.ReadAllText(file))
         Use(window, "Indent", 2)

@@ -86,6 +86,34 @@ Public Module UI
     End Sub
 
     ''' <summary>
+    ''' Picks path in the next GTK file chooser and accepts it once the chooser shows that file:
+    ''' an answer given before is refused or lost while the chooser is still busy (cancels after 10 s).
+    ''' </summary>
+    Public Sub AnswerFileDialog(path As String)
+        Dim ticks = 0
+        Run(Sub()
+                Dim timer As New UITimer With {.Interval = 0.1}
+                AddHandler timer.Elapsed,
+                    Sub()
+                        Dim d = Gtk.Window.ListToplevels().OfType(Of Gtk.FileChooserDialog)().FirstOrDefault(Function(x) x.Visible)
+                        If d Is Nothing Then Return
+                        ticks += 1
+                        If d.Filename = path OrElse ticks > 100 Then
+                            timer.Stop()
+                            d.Respond(If(ticks > 100, Gtk.ResponseType.Cancel, Gtk.ResponseType.Accept))
+                        ElseIf ticks Mod 10 <> 1 Then
+                            ' still settling
+                        ElseIf d.Action = Gtk.FileChooserAction.Save Then
+                            d.SetCurrentFolder(IO.Path.GetDirectoryName(path)) : d.CurrentName = IO.Path.GetFileName(path)
+                        Else
+                            d.SetFilename(path)
+                        End If
+                    End Sub
+                timer.Start()
+            End Sub)
+    End Sub
+
+    ''' <summary>
     ''' A private field of the object, as the program's own code reads it.
     ''' </summary>
     Public Function FieldOf(Of T)(target As Object, name As String) As T
