@@ -19,12 +19,16 @@ Public Module Program
     End Sub
 
     ''' <summary>
-    ''' Reads the files and posts their lines to the formula writer as one OpenFiles message.
+    ''' Reads the files and posts their lines to the formula writer as one OpenFiles message. A file
+    ''' that cannot be read is skipped.
     ''' </summary>
     Public Sub PostFiles(paths As String())
         Dim lines As New List(Of String)
         For Each path In paths
-            lines.AddRange(File.ReadAllLines(path))
+            Try
+                lines.AddRange(File.ReadAllLines(path))
+            Catch
+            End Try
         Next
         If paths.Length > 0 Then EventRaiser.Post(Of EventArgsType)({EventArgsType.StatusKind.OpenFiles, lines.ToArray()})
     End Sub

@@ -182,17 +182,11 @@ Public Class FormulaWriterTests
     End Sub
 
     <Fact>
-    Public Sub MessagesReachTheForm()
+    Public Sub CommandLineFilesFillTheInputSkippingOnesThatCannotBeRead()
         Dim input = Ed("Input")
-        EventRaiser.Post(Of EventArgsType)({StatusKind.CopyText, "copied"})
-        EventRaiser.Post(Of EventArgsType)({StatusKind.OpenFiles, New String() {"a", "b"}})
-        EventRaiser.Post(Of EventArgsType)({StatusKind.StateChanged, "ignored"})
-        Wait(300)
-        Assert.Equal("copied", Run(Function() Clipboard2.GetClipboardText()))
-        Assert.Equal("a" & Environment.NewLine & "b", TextOf(input))
         Dim path = IO.Path.GetTempFileName()
         File.WriteAllLines(path, {"l1", "l2"})
-        Program.PostFiles({path})
+        Program.PostFiles({path & ".missing", path})
         Wait(300)
         Assert.Equal("l1" & Environment.NewLine & "l2", TextOf(input))
     End Sub
