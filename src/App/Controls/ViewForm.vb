@@ -65,12 +65,14 @@ Namespace App.Controls
                                 MainWindowGuard.NavigateBack()
                                 Return
                                End If
-                               ' On GTK, closing the main form disposes every other window, so the
-                               ' main form is the last one and its close quits the application.
+                               ' On GTK, closing the main form disposes every other window and quits
+                               ' once the close is done, as a native dialog left behind would keep the
+                               ' application running.
                                If Me.Platform.IsGtk Then
                                 For Each u In Application.Instance.Windows
                                  If u IsNot Me Then u.Dispose()
                                 Next
+                                Application.Instance.AsyncInvoke(AddressOf Application.Instance.Quit)
                                End If
                               End Sub
   End Sub
