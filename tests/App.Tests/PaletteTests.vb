@@ -89,6 +89,12 @@ Public Class PaletteTests
                 Entry(p, "Read from clipboard")
                 Assert.Equal("S33", Shape(t(0).XFigure))
                 Assert.Equal("P22", Shape(t(7).XFigure))
+                Dim reported = False
+                AnswerNextDialog(Of Gtk.MessageDialog)(Gtk.ResponseType.Ok, Sub(d) reported = True)
+                Clipboard2.SetClipboardText("<palette><figure row=""0"" column=""0"" level=""99999999999"" /></palette>")
+                Entry(p, "Read from clipboard")
+                Assert.True(reported)
+                Assert.Equal("S33", Shape(t(0).XFigure))
             End Sub)
     End Sub
 
