@@ -84,6 +84,10 @@ Public Class ProofTreeTests
         Use(window, "Expand", 0)
         Use(window, "Delete", 1)
         Assert.Equal("a,c", Outline(Shown(window)))
+        ' A selected node under another selected node outdents with it.
+        window = Open("a|  b|    c|  d|e")
+        Use(window, "Outdent", 1, 2)
+        Assert.Equal("a(d),b(c),e", Outline(Shown(window)))
     End Sub
 
     <Fact>

@@ -146,12 +146,13 @@ Public Class HelpWindow
 
     ''' <summary>
     ''' Each node moves up a level, just after its parent; the last first, so siblings keep their order.
+    ''' A node under another of the nodes moves with that one.
     ''' </summary>
     Public Sub Outdent(nodes As VisualProofNode())
         For Each node In nodes.Reverse()
             Dim parent = DirectCast(node.Parent, TreeGridItem)
             Dim grandParent = TryCast(parent.Parent, TreeGridItem)
-            If grandParent IsNot Nothing Then
+            If grandParent IsNot Nothing AndAlso Not nodes.Any(Function(n) n.Descendants(True).Contains(node)) Then
                 parent.Children.Remove(node)
                 grandParent.Children.Insert(grandParent.Children.IndexOf(parent) + 1, node)
             End If
