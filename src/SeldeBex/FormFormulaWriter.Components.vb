@@ -100,7 +100,7 @@ Partial Public Class FormFormulaWriter
     End Function
 
     ''' <summary>
-    ''' Brings the toolbar captions up to date; with focusInput the input editor takes the focus.
+    ''' Brings the toolbar captions up to date.
     ''' </summary>
     Public Sub RefreshAsync(focusInput As Boolean)
         For i = 0 To 2
@@ -110,7 +110,6 @@ Partial Public Class FormFormulaWriter
         For i = 0 To 1
             Row_Multi_Substitution(i).SetCaption(ShortcutText(i + 7))
         Next
-        If focusInput Then Text_Input.Focus()
     End Sub
 
     Public Sub SetInputLines(lines As String())

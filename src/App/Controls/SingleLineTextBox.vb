@@ -64,7 +64,7 @@ Partial Public Class SingleLineTextBox
                                     WriteText(CStr(KeyCommands.Command5(Nothing)))
                                 End If
                                 If e.IsKeyDown(Keys.D6, Keys.Control Or Keys.Shift) Then
-                                    ' The variant is picked from FontSettings.IsAlternateMode at
+                                    ' The variant is picked from FontSettings.UseAlternateGlyphs at
                                     ' the moment the key is pressed.
                                     WriteText(CStr(If(FontSettings.UseAlternateGlyphs(), KeyCommands.Command6Alternate(Nothing), KeyCommands.Command6(Nothing))))
                                 End If
@@ -135,8 +135,7 @@ Partial Public Class SingleLineTextBox
     End Function
 
     ''' <summary>
-    ''' The interface member is implemented privately so it does not clash with the inherited
-    ''' HasFocus.
+    ''' The inherited HasFocus, under a private name; it implements no interface member.
     ''' </summary>
     Private ReadOnly Property iHasFocus As Boolean
         Get
