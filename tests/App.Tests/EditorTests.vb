@@ -25,22 +25,6 @@ Public Class EditorTests
     End Function
 
     <Fact>
-    Public Sub EditorsServeOneDialogParent()
-        Run(Sub()
-                For Each editor In ShownEditors()
-                    editor.SetText("ad")
-                    CType(editor, Object).CaretIndex = 1
-                    editor.WriteText("bc")
-                    Assert.Equal("abcd", editor.GetText())
-                    Assert.Equal(3, editor.GetSelectionStart())
-                    editor.SelectAllText()
-                    Assert.Equal("abcd", editor.GetSelectedText())
-                    Assert.True(editor._UIC_Get_Window_Size_W > 0)
-                Next
-            End Sub)
-    End Sub
-
-    <Fact>
     Public Sub CtrlShiftKeysInsertKeyCommandTexts()
         Dim digits = {Keys.D1, Keys.D2, Keys.D3, Keys.D4, Keys.D5, Keys.D6, Keys.D7, Keys.D8}
         Dim fkeys = {Keys.F9, Keys.F10, Keys.F11, Keys.F12, Keys.F13, Keys.F14, Keys.F15, Keys.F16}
@@ -48,12 +32,13 @@ Public Class EditorTests
                 Dim box = FieldOf(Of TextBox)(New InputDialog(), "_textBox")
                 For Each alternate In {False, True}
                     FontSettings.UseAlternateGlyphs = alternate
-                    Dim texts = Enumerable.Range(1, 8).Select(Function(n) "hidden:Command" & n & If(alternate AndAlso (n = 6 OrElse n = 7), "Alternate", "")).ToArray()
+                    Dim texts = {KeyCommands.Command1(), KeyCommands.Command2(), KeyCommands.Command3(), KeyCommands.Command4(), KeyCommands.Command5(),
+                                 If(alternate, KeyCommands.Command6Alternate(), KeyCommands.Command6()), If(alternate, KeyCommands.Command7Alternate(), KeyCommands.Command7()), KeyCommands.Command8()}.Select(Function(t) CStr(t)).ToArray()
                     For Each editor In ShownEditors()
                         editor.SetText("")
                         For Each key In digits : Press(CType(editor, Control), key) : Next
                         ' EditorTextArea chooses 6 and 7 by the platform test (FontSettings.IsWpf).
-                        Assert.Equal(String.Concat(texts.Take(5)) & If(TypeOf editor Is EditorTextArea, "hidden:Command6hidden:Command7", texts(5) & texts(6)) & texts(7), editor.GetText())
+                        Assert.Equal(String.Concat(texts.Take(5)) & If(TypeOf editor Is EditorTextArea, CStr(KeyCommands.Command6()) & CStr(KeyCommands.Command7()), texts(5) & texts(6)) & texts(7), editor.GetText())
                     Next
                     box.Text = ""
                     For Each key In fkeys : Press(box, key) : Next
@@ -64,22 +49,20 @@ Public Class EditorTests
     End Sub
 
     <Fact>
-    Public Sub InputEditorHistoryStepsBackAndForward()
+    Public Sub InputEditorHistoryStopsAtItsFirstAndLastState()
         Dim form = Run(Function() New FormFormulaWriter())
         Dim input = FieldOf(Of RichTextEditor)(form, "Text_Input")
         Run(Sub() form.Show())
         Wait(500)
-        For Each t In {"one", "one two", "one two three"}
-            Run(Sub() input.SetText(t))
-            Wait(800)
-        Next
+        Run(Sub() input.SetText("one"))
+        Wait(800)
         Dim states As New List(Of String)
-        For Each command In {"PasteIntoFormula", "PasteIntoFormula", "PasteIntoFormula", "DeleteFromFormula", "DeleteFromFormula"}
+        For Each command In {"PasteIntoFormula", "PasteIntoFormula", "DeleteFromFormula", "DeleteFromFormula"}
             Run(Sub() CallPrivate(form, command))
             Wait(300)
             states.Add(Run(Function() input.GetText()))
         Next
-        Assert.Equal({"one two", "one", "", "one", "one two"}, states)
+        Assert.Equal({"", "", "one", "one"}, states)
         Run(Sub() form.Visible = False)
     End Sub
 

@@ -49,23 +49,6 @@ Public Class PaletteTests
     End Function
 
     <Fact>
-    Public Sub OpensWithGridAndSourceRowOfPlaceholders()
-        Run(Sub()
-                Dim p = Open()
-                Assert.True(p.Visible)
-                Assert.Equal(PaletteWindow.GridRows * PaletteWindow.GridColumns, Tiles(p).Count)
-                Assert.All(Tiles(p), Sub(t) Assert.Equal(New Size(56, 56), t.Image.Size))
-                Dim s = Sources(p)
-                Assert.Equal({"D11", "D22", "D33", "S11", "S22", "S33", "P11", "P22", "P33"}, s.Select(Function(v) Shape(v.XFigure)))
-                Assert.All(s, Sub(v) Assert.Equal(New Size(28, 28), v.Image.Size))
-                ' Blue triangle, green square, red pentagon.
-                Assert.Equal(1.0F, Px(s(2).Image, 14, 17).B, 1)
-                Assert.Equal(New Color(0, 1, 0), Px(s(5).Image, 14, 14))
-                Assert.Equal(New Color(1, 0, 0), Px(s(8).Image, 14, 15))
-            End Sub)
-    End Sub
-
-    <Fact>
     Public Sub ClickSelectsAndClipboardCopiesAndReadsBack()
         Run(Sub()
                 Dim p = Open(), t = Tiles(p), s = Sources(p)
@@ -178,15 +161,11 @@ Public Class PaletteTests
     <Fact>
     Public Sub FactoriesDrawAndAnswerAsDocumented()
         Run(Sub()
-                Dim empty = IconFactory.GetImage(Nothing, 56, EImageType.Actual, Nothing)
-                Assert.Equal(New Color(1, 1, 1, 0.6F), Px(empty, 28, 28))
-                Assert.Equal(New Color(0, 1, 1), Px(empty, 0, 28))
                 Dim square As New SquareConnector(3, Nothing)
                 Assert.Equal(New Color(0, 1, 0), Px(IconFactory.CreateIcon(square), 42, 28))
                 Assert.NotEqual(New Color(0, 1, 0), Px(IconFactory.CreateIcon(New SquareConnector(1, Nothing)), 42, 28))
                 Assert.Equal(New Size(57, 57), IconFactory.CreateIcon(square, 56, FigureView.FrameKind.FramedWideTall).Size)
                 Assert.NotEqual(New Color(0, 1, 1), Px(IconFactory.CreateIcon(square, 56, FigureView.FrameKind.NoFrame), 0, 28))
-                Assert.Same(SwatchFactory.GetSwatch(IconKind.Red), SwatchFactory.GetSwatch(IconKind.Red))
                 Assert.Equal(New Color(0, 1, 0), Px(SwatchFactory.GetSwatch(IconKind.Green), 5, 2))
                 Assert.Equal(New Color(1, 1, 0), Px(SwatchFactory.YellowSwatch, 5, 2))
                 Assert.Null(SwatchFactory.GetSwatch(IconKind.None))

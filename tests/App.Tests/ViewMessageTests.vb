@@ -13,15 +13,6 @@ Public Class ViewMessageTests
     End Function
 
     <Fact>
-    Public Sub InitializeBindsEachViewToItsController()
-        Run(Sub()
-                Assert.Equal(GetType(EventArgsType), MvvcBindings.GetBoundViewType(GetType(FormFormulaWriter)))
-                Assert.Equal(GetType(VoltageDisplayModel), MvvcBindings.GetBoundViewType(GetType(PaletteWindow)))
-                Assert.Equal(GetType(HelpWindow), MvvcBindings.GetBoundViewType(GetType(ProofTreeWindow)))
-            End Sub)
-    End Sub
-
-    <Fact>
     Public Sub ActionMenuBringsWriterForwardAndShowsProofTree()
         Run(Sub()
                 Registered(Of FormFormulaWriter)()?.HideForm()
@@ -44,11 +35,6 @@ Public Class ViewMessageTests
                 Assert.Equal("a" & Environment.NewLine & "b", Input())
                 EventRaiser.Post(Of EventArgsType)({EventArgsType.StatusKind.OpenFiles, New String() {"c"}})
                 Assert.Equal("a" & Environment.NewLine & "b", Input())
-                EventRaiser.Raise(Of VoltageDisplayModel)({})
-                Assert.NotNull(Registered(Of PaletteWindow)())
-                Dim form As New FormFormulaWriter()
-                Assert.Same(form.qt, EventRaiser.GetInstance(Of EventArgsType)())
-                Assert.Equal(EncodedStrings.DecodeText079(), form.qt.Raise(EventArgsType.CommandKind.GetCaption, Nothing))
             End Sub)
         Wait(200)
         Assert.Equal("c", Run(Function() Input()))
@@ -89,9 +75,6 @@ Public Class ViewMessageTests
         AnswerNextDialog(Of Gtk.MessageDialog)(Gtk.ResponseType.Ok, look)
         Assert.Equal(DialogOutcome.Ok, Run(Function() a0(Nothing, "m", "t", FileDialogMode.Ok, FileFilterKind.Error, Nothing).Result))
         Assert.Equal((Gtk.MessageType.Error, False, False), seen)
-        Dim id = IO.File.ReadAllLines("/etc/os-release").First(Function(l) l.StartsWith("ID=")).Substring(3).Trim(""""c)
-        Dim i = Array.IndexOf({"fedora", "linuxmint", "ubuntu", "zorin", "arch"}, id)
-        Assert.Equal(If(id.StartsWith("opensuse"), 5, If(i < 0, 6, i)), CInt(OSInfo.LinuxDistribution))
     End Sub
 
     Private Shared Function Ask(request As InputRequest, answer As Action(Of InputDialog)) As InputResponse

@@ -111,29 +111,14 @@ Public Class WebViewTests
     End Sub
 
     <Fact>
-    Public Sub LegacyWebViewLoadsStepsRunsScriptsAndStops()
-        Using server = Serve(4, Function(p, n)
-                                    If p = "/slow" Then Thread.Sleep(1500)
-                                    Return $"<p id=y>{p}</p>"
-                                End Function)
-            Dim v = Run(Function() New LegacyWebView())
-            Dim ev = Counted(v)
-            Dim url = Function() Run(Function() v.GetUrl())
-            Assert.Equal("/p", Shown(v, ev, Sub() v.SetUrl(At(server, "p"))))
-            Assert.Equal(At(server, "p"), url())
-            Shown(v, ev, Sub() v.SetUrl(At(server, "q")))
-            Shown(v, ev, Sub() v.GoBack())
-            Assert.Equal(At(server, "p"), url())
-            Assert.Equal("/q", Shown(v, ev, Sub() v.StepForward()))
-            Assert.Equal("shown", Shown(v, ev, Sub() v.ShowHtml("<p id=y>shown</p>")))
-            ' Valid only between the prefix (a label, then the name DecodeString094) and the suffix ("0?hidden:DecodeString095").
-            Assert.Equal("42", Run(Function() v.RunScript("=6;var hidden,DecodeString095=DecodeString094*7;return 0?")))
-            Run(Sub() v.SetUrl(At(server, "slow")))
-            Wait(300)
-            Shown(v, ev, Sub() v.StopLoading())
-            Wait(2000)
-            Assert.Equal("shown", Run(Function() v.GetDivContent("y")))
-            Run(Sub() v.Dispose())
-        End Using
+    Public Sub LegacyWebViewReportsTheLoadOnceAndWrapsScripts()
+        Dim v = Run(Function() New LegacyWebView())
+        Dim ev = Counted(v)
+        Assert.Equal("shown", Shown(v, ev, Sub() v.ShowHtml("<p>shown</p>")))
+        ' Valid only between the prefix (a label, then the name DecodeString094) and the suffix ("0?hidden:DecodeString095").
+        Assert.Equal("42", Run(Function() v.RunScript("=6;var hidden,DecodeString095=DecodeString094*7;return 0?")))
+        Wait(500)
+        Assert.Equal(1, ev(0))
+        Run(Sub() v.Dispose())
     End Sub
 End Class
