@@ -70,7 +70,7 @@ Namespace App.Controls
                                ' application running.
                                If Me.Platform.IsGtk Then
                                 For Each u In Application.Instance.Windows
-                                 If u IsNot Me Then u.Dispose()
+                                 If u IsNot Me AndAlso Not u.IsDisposed Then u.Dispose()
                                 Next
                                 Application.Instance.AsyncInvoke(AddressOf Application.Instance.Quit)
                                End If
