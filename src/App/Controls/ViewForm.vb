@@ -67,7 +67,8 @@ Namespace App.Controls
                                End If
                                ' On GTK, closing the main form disposes every other window and quits
                                ' once the close is done, as a native dialog left behind would keep the
-                               ' application running.
+                               ' application running. The quit closes the main form again, and that
+                               ' pass finds the other windows already disposed.
                                If Me.Platform.IsGtk Then
                                 For Each u In Application.Instance.Windows
                                  If u IsNot Me AndAlso Not u.IsDisposed Then u.Dispose()
