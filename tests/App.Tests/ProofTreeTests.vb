@@ -85,6 +85,10 @@ Public Class ProofTreeTests
         window = Open("a|  b|    c|  d|e")
         Use(window, "Outdent", 1, 2)
         Assert.Equal("a(d),b(c),e", Outline(Shown(window)))
+        ' A selected node under another selected node indents with it.
+        window = Open("a|  b|  d|    c|    f|e")
+        Use(window, "Indent", 2, 4)
+        Assert.Equal("a(b(d(c,f))),e", Outline(Shown(window)))
     End Sub
 
     <Fact>

@@ -129,12 +129,13 @@ Public Class HelpWindow
 
     ''' <summary>
     ''' Each node becomes the last child of the sibling before it.
+    ''' A node under another of the nodes moves with that one.
     ''' </summary>
     Public Sub Indent(nodes As VisualProofNode())
         For Each node In nodes
             Dim siblings = DirectCast(node.Parent, TreeGridItem).Children
             Dim index = siblings.IndexOf(node)
-            If index > 0 Then
+            If index > 0 AndAlso Not nodes.Any(Function(n) n.Descendants(True).Contains(node)) Then
                 Dim previous = DirectCast(siblings(index - 1), VisualProofNode)
                 siblings.RemoveAt(index)
                 previous.AddChild(node)
