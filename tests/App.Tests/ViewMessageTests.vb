@@ -93,7 +93,7 @@ Public Class ViewMessageTests
 
     <Fact>
     Public Sub InputDialogAnswersOkCancelAndClosed()
-        Dim text As String = Nothing, caret As Integer
+        Dim text As String = Nothing, selected As String = Nothing, caret As Integer
         Dim ok = Ask(New InputRequest With {.DefaultText = "  x  "}, Sub(d) FieldOf(Of Button)(d, "_okButton").PerformClick())
         Assert.Equal((CType(ResponseKind.Ok, ResponseKind?), "x"), (ok.Response, ok.ResponseText))
         Assert.Equal(ResponseKind.Cancel, Ask(New InputRequest, Sub(d) FieldOf(Of Button)(d, "_cancelButton").PerformClick()).Response)
@@ -101,10 +101,10 @@ Public Class ViewMessageTests
         Dim marker = CStr(EncodedStrings.DecodeString083())
         Ask(New InputRequest With {.DefaultText = "ab", .CaretIndex = 9}, Sub(d)
                                                                              Dim box = FieldOf(Of TextBox)(d, "_textBox")
-                                                                             text = box.Text : caret = box.CaretIndex
+                                                                             text = box.Text : caret = box.CaretIndex : selected = box.SelectedText
                                                                              d.Close()
                                                                          End Sub)
-        Assert.Equal(("ab" & marker, 2), (text, caret))
+        Assert.Equal(("ab" & marker, 2, ""), (text, caret, selected))
         Ask(New InputRequest With {.DefaultText = "a" & Environment.NewLine & "b"}, Sub(d)
                                                                                        text = FieldOf(Of TextBox)(d, "_textBox").Text
                                                                                        d.Close()

@@ -127,7 +127,8 @@ Partial Public Class InputDialog
                                                dialog._textBox.CaretIndex = caretPosition.Value
                                            End If
                                            If caretPosition.HasValue Then
-                                               dialog._textBox.Selection = New Range(Of Integer)(caretPosition.Value)
+                                               ' An end one less than the start is an empty range: the caret, no selection.
+                                               dialog._textBox.Selection = New Range(Of Integer)(caretPosition.Value, caretPosition.Value - 1)
                                            End If
 
                                            caretTimer.Stop()
