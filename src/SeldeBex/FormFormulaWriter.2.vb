@@ -119,9 +119,10 @@ Partial Public Class FormFormulaWriter
 
         If Dialog.ShowDialog(Me) = DialogResult.Ok Then
             Try
-                ' Write failures are swallowed, so the dialog closes with no message.
+                ' A write failure is reported under the dialog's title.
                 File.WriteAllText(Dialog.FileName, Text_Input.Text)
-            Catch
+            Catch ex As Exception
+                FileDialogService.a1(Me, ex.Message, Dialog.Title, FileDialogService.FileDialogMode.Ok, FileDialogService.FileFilterKind.Error, Nothing)
             End Try
         End If
     End Sub

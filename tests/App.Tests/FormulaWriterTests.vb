@@ -76,6 +76,7 @@ Public Class FormulaWriterTests
         AnswerFileDialog(Path.Combine(dir, "saved.txt"))
         Click("File", "Save input…")
         Assert.Equal("to save", File.ReadAllText(Path.Combine(dir, "saved.txt")))
+        Assert.True(SaveFailureIsReported(Sub() Click("File", "Save input…")))
     End Sub
 
     <Fact>

@@ -93,6 +93,7 @@ Public Class PaletteTests
         AnswerFileDialog(path)
         Run(Sub() Press(p, "Save…"))
         Assert.Contains("<palette><figure row=""0"" column=""3"" shape=""pentagon"" level=""3"" label=""3"" /></palette>", IO.File.ReadAllText(path))
+        Assert.True(SaveFailureIsReported(Sub() Run(Sub() Press(p, "Save…"))))
         Run(Sub() Open())
         AnswerFileDialog(path)
         Run(Sub() Entry(p, "Open…"))

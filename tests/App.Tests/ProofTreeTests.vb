@@ -123,6 +123,7 @@ Public Class ProofTreeTests
         AnswerFileDialog(file)
         Use(window, "Export outline…")
         Assert.Equal(String.Join(Environment.NewLine, "a", "  b", "c"), IO.File.ReadAllText(file))
+        Assert.True(SaveFailureIsReported(Sub() Use(window, "Export outline…")))
         Use(window, "Indent", 2)
         SetInput(IO.File.ReadAllText(file))
         Use(window, "Redraw")

@@ -114,6 +114,18 @@ Public Module UI
     End Sub
 
     ''' <summary>
+    ''' Runs save, whose file chooser is given a path that cannot be written (/proc takes no new
+    ''' files, even from root), and tells whether an error box was shown.
+    ''' </summary>
+    Public Function SaveFailureIsReported(save As Action) As Boolean
+        Dim reported = False
+        AnswerFileDialog("/proc/unwritable.txt")
+        AnswerNextDialog(Of Gtk.MessageDialog)(Gtk.ResponseType.Ok, Sub(d) reported = d.MessageType = Gtk.MessageType.Error)
+        save()
+        Return reported
+    End Function
+
+    ''' <summary>
     ''' A private field of the object, as the program's own code reads it.
     ''' </summary>
     Public Function FieldOf(Of T)(target As Object, name As String) As T

@@ -70,11 +70,11 @@ Partial Public Class PaletteWindow
         dialog.CurrentFilter = fileFilter
         If dialog.ShowDialog(Me) = DialogResult.Ok Then
             Try
-                ' A failed write is swallowed, so the user gets no report and the model is
-                ' unchanged.
+                ' A failed write is reported under the dialog's title; the model is unchanged.
                 System.IO.File.WriteAllText(dialog.FileName, _pvoltageDisplayModel.PciDataContainer.GetSnapshot().SerializeToXmlDoc().OuterXml)
-            Catch
+            Catch ex As Exception
                 'not encapsulating this.
+                FileDialogService.a1(Me, ex.Message, dialog.Title, FileDialogService.FileDialogMode.Ok, FileDialogService.FileFilterKind.Error, Nothing)
             End Try
         End If
     End Sub

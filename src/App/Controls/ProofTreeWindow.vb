@@ -128,12 +128,13 @@ Partial Public Class ProofTreeWindow
 		End If
 		sfd.Filters.Add(filt)
 		sfd.CurrentFilter=filt
-		' Nothing is written when the dialog is cancelled, and a failed write ends the method
-		' without any message.
+		' Nothing is written when the dialog is cancelled, and a failed write is reported under
+		' the dialog's title.
 		If DialogResult.Ok = sfd.ShowDialog(Me) Then
 			Try
 				System.IO.File.WriteAllText(sfd.FileName, presenter.Model.ExportText())
-			Catch
+			Catch ex As Exception
+				FileDialogService.a1(Me, ex.Message, sfd.Title, FileDialogService.FileDialogMode.Ok, FileDialogService.FileFilterKind.Error, Nothing)
 				Return
 			End Try
 		End If
