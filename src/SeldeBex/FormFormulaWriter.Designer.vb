@@ -15,26 +15,26 @@ Partial Public Class FormFormulaWriter
 
 #Region "Command action event handlers"
     Protected Sub UndoEdit()
-        MyView.__n8e420e6f1e821cf567e2ab18().RequestCopy()
-    End Sub
-    Protected Sub RedoEdit()
-        MyView.__n8e420e6f1e821cf567e2ab18().RequestCut()
-    End Sub
-    Protected Sub CutSelection()
-        MyView.__n8e420e6f1e821cf567e2ab18().RequestPaste()
-    End Sub
-    Protected Sub CopySelection()
-        MyView.__n8e420e6f1e821cf567e2ab18().__nebed9e03c3dfc927d4fffcaf()
-    End Sub
-    Protected Sub PasteIntoFormula()
         If MyView.__n8e420e6f1e821cf567e2ab18() Is Text_Input Then
             Text_Input.PasteNewestImageAsync()
         End If
     End Sub
-    Protected Sub DeleteFromFormula()
+    Protected Sub RedoEdit()
         If MyView.__n8e420e6f1e821cf567e2ab18() Is Text_Input Then
             Text_Input.PasteOldestImageAsync()
         End If
+    End Sub
+    Protected Sub CutSelection()
+        MyView.__n8e420e6f1e821cf567e2ab18().RequestCut()
+    End Sub
+    Protected Sub CopySelection()
+        MyView.__n8e420e6f1e821cf567e2ab18().RequestCopy()
+    End Sub
+    Protected Sub PasteIntoFormula()
+        MyView.__n8e420e6f1e821cf567e2ab18().RequestPaste()
+    End Sub
+    Protected Sub DeleteFromFormula()
+        MyView.__n8e420e6f1e821cf567e2ab18().__nebed9e03c3dfc927d4fffcaf()
     End Sub
 #End Region
 

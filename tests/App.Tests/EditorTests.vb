@@ -57,7 +57,7 @@ Public Class EditorTests
         Run(Sub() input.SetText("one"))
         Wait(800)
         Dim states As New List(Of String)
-        For Each command In {"PasteIntoFormula", "PasteIntoFormula", "DeleteFromFormula", "DeleteFromFormula"}
+        For Each command In {"UndoEdit", "UndoEdit", "RedoEdit", "RedoEdit"}
             Run(Sub() CallPrivate(form, command))
             Wait(300)
             states.Add(Run(Function() input.GetText()))
