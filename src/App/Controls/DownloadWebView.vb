@@ -97,6 +97,7 @@ Public Class DownloadWebView
         ' GoBack and GoForward set Muri before calling in, so this is True for them and history is
         ' left as they arranged it.
         Dim is_same_url As Boolean = purl = Muri
+        Dim previous_uri As Uri = Muri
 
         '
         ' if new url is different than existing, then the current url becomes the old one and is saved in back_uris
@@ -144,7 +145,7 @@ Public Class DownloadWebView
                 ' restore the previous url, or clear it when there was no url
                 '
 
-                If Not purl Is Nothing Then
+                If Not previous_uri Is Nothing Then
                     Muri = Mback_uris.Pop()
                 Else
                     Muri = Nothing
