@@ -87,10 +87,12 @@ Public Class IconFactory
         If level > 0 AndAlso sides = 3 Then
             g.FillPolygon(New Color(0, 0, 1, 0.7), pts)
         End If
+        pen.Dispose()
         pen = New Pen(New Color(0, 0, 0, 1), If(sides = 3, 0.8, 0.7))
         If level > 0 Then
             g.DrawPolygon(pen, pts)
         End If
+        pen.Dispose()
         ' The label origin overwrites the earlier frame offsets. Level-3 squares place it near the
         ' centre; everything else places it at (4, 1).
         If level = 3 AndAlso sides = 4 Then
@@ -101,9 +103,12 @@ Public Class IconFactory
             boxy = 1
         End If
         If label IsNot Nothing Then
-            g.DrawText(New Font(SystemFont.Default), New Color(0, 0, 0, 1), boxx, boxy, label)
+            Using labelFont As New Font(SystemFont.Default)
+                g.DrawText(labelFont, New Color(0, 0, 0, 1), boxx, boxy, label)
+            End Using
         End If
         g.Flush()
+        g.Dispose()
         Return bmp
     End Function
 
@@ -122,7 +127,9 @@ Public Class IconFactory
         Dim pen = New Pen(New Color(0, 0, 0, 1), 4)
         g.DrawLine(pen, 10, 19, 40, 19)
         g.DrawLine(pen, 10, 30, 40, 30)
+        pen.Dispose()
         g.Flush()
+        g.Dispose()
         Return image
     End Function
 

@@ -20,6 +20,7 @@ Public Class SwatchFactory
 
         graphics1.Clear(New Color(red, green, blue, alpha))
         graphics1.Flush()
+        graphics1.Dispose()
         Return myBitmap
     End Function
 
