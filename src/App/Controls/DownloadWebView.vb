@@ -108,12 +108,13 @@ Public Class DownloadWebView
                 Mback_uris.Push(Muri)
             End If
             Muri = purl
-            ' Any new url discards the forward history, as in a normal browser.
-            Mforward_uris.Clear()
         End If
 
         Try
             ShowHtml(phtml_content)
+
+            ' Any new url that shows discards the forward history, as in a normal browser.
+            If Not is_same_url Then Mforward_uris.Clear()
 
             '
             ' remember new html content
