@@ -1,21 +1,21 @@
 Imports Eto.Forms
 Imports App.Controls
-Imports __n5feceb66ffc86f38d952786c
+Imports App
 
 Namespace SeldeBex
 Partial Public Class FormFormulaWriter
     Inherits ViewForm
     Public Sub ShowAboutDialog(parent As ViewForm)
         Dim AboutBox = New AboutDialog() With {
-            .Version = AppInfo.__nfeded4beb3111c85686fc794,
+            .Version = AppInfo.Version,
             .ProgramName = CStr(EncodedStrings.DecodeString004()),
-            .ProgramDescription = AppInfo.__n63c094373a4b57e1d7c51a7a,
-            .Copyright = AppInfo.__n3fa3454d96333fde8d620741
+            .ProgramDescription = AppInfo.Description,
+            .Copyright = AppInfo.Copyright
             }
 
         ' On GTK the first entry is overwritten, so this array must hold at least one element
         ' there, or the assignment throws.
-        Dim Developers As String() = AppInfo.__n8d74f8808690aadc498be491()
+        Dim Developers As String() = AppInfo.Developers()
         If Platform.IsGtk Then
             Developers(0) = CStr(EncodedStrings.DecodeText083())
         End If

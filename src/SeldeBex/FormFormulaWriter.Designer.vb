@@ -1,6 +1,6 @@
 Imports Eto.Forms
 Imports App.Controls
-Imports __n5feceb66ffc86f38d952786c
+Imports App
 
 Namespace SeldeBex
 Partial Public Class FormFormulaWriter

@@ -1,5 +1,5 @@
 Imports System.IO
-Imports __n5feceb66ffc86f38d952786c
+Imports App
 Imports App.Controls.EventArgsType
 Imports App.Controls.FontSettings
 
@@ -175,7 +175,7 @@ Public Class FormulaWriterTests
         AnswerNextDialog(Of Gtk.AboutDialog)(Gtk.ResponseType.Close, Sub(d) shown = {d.Version, d.Comments, d.Copyright, d.Authors(0)})
         Click("About", "About…")
         Wait(800)
-        Assert.Equal({AppInfo.__nfeded4beb3111c85686fc794, AppInfo.__n63c094373a4b57e1d7c51a7a, AppInfo.__n3fa3454d96333fde8d620741, EncodedStrings.DecodeText083()}, shown)
+        Assert.Equal({AppInfo.Version, AppInfo.Description, AppInfo.Copyright, EncodedStrings.DecodeText083()}, shown)
     End Sub
 
     <Fact>

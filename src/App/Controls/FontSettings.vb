@@ -71,21 +71,21 @@ Public NotInheritable Class Defaults
 End Class
 End Namespace
 
-Namespace __n5feceb66ffc86f38d952786c
+Namespace App
 ''' <summary>
 ''' The program's version, description, copyright and developers, read from its assembly.
 ''' </summary>
 Public NotInheritable Class AppInfo
     Private Shared ReadOnly Assembly As Assembly = GetType(AppInfo).Assembly
 
-    Public Shared ReadOnly Property __nfeded4beb3111c85686fc794 As String =
+    Public Shared ReadOnly Property Version As String =
         Assembly.GetCustomAttribute(Of AssemblyInformationalVersionAttribute)()?.InformationalVersion
-    Public Shared ReadOnly Property __n63c094373a4b57e1d7c51a7a As String =
+    Public Shared ReadOnly Property Description As String =
         Assembly.GetCustomAttribute(Of AssemblyDescriptionAttribute)()?.Description
-    Public Shared ReadOnly Property __n3fa3454d96333fde8d620741 As String =
+    Public Shared ReadOnly Property Copyright As String =
         Assembly.GetCustomAttribute(Of AssemblyCopyrightAttribute)()?.Copyright
 
-    Public Shared Function __n8d74f8808690aadc498be491() As String()
+    Public Shared Function Developers() As String()
         Return New String() {Assembly.GetCustomAttribute(Of AssemblyCompanyAttribute)()?.Company}
     End Function
 End Class
