@@ -78,7 +78,7 @@ Partial Public Class FormFormulaWriter
         Dim row As New StackLayout With {.Orientation = Orientation.Horizontal, .Spacing = 5}
         For number = first To last
             Dim shortcut = number
-            row.Items.Add(New StyledButton(Sub() MyView.__n8e420e6f1e821cf567e2ab18().WriteText(ShortcutText(shortcut))))
+            row.Items.Add(New StyledButton(Sub() MyView.GetFocusedEditor().WriteText(ShortcutText(shortcut))))
         Next
         Return row
     End Function

@@ -15,26 +15,26 @@ Partial Public Class FormFormulaWriter
 
 #Region "Command action event handlers"
     Protected Sub UndoEdit()
-        If MyView.__n8e420e6f1e821cf567e2ab18() Is Text_Input Then
+        If MyView.GetFocusedEditor() Is Text_Input Then
             Text_Input.PasteNewestImageAsync()
         End If
     End Sub
     Protected Sub RedoEdit()
-        If MyView.__n8e420e6f1e821cf567e2ab18() Is Text_Input Then
+        If MyView.GetFocusedEditor() Is Text_Input Then
             Text_Input.PasteOldestImageAsync()
         End If
     End Sub
     Protected Sub CutSelection()
-        MyView.__n8e420e6f1e821cf567e2ab18().RequestCut()
+        MyView.GetFocusedEditor().RequestCut()
     End Sub
     Protected Sub CopySelection()
-        MyView.__n8e420e6f1e821cf567e2ab18().RequestCopy()
+        MyView.GetFocusedEditor().RequestCopy()
     End Sub
     Protected Sub PasteIntoFormula()
-        MyView.__n8e420e6f1e821cf567e2ab18().RequestPaste()
+        MyView.GetFocusedEditor().RequestPaste()
     End Sub
     Protected Sub DeleteFromFormula()
-        MyView.__n8e420e6f1e821cf567e2ab18().__nebed9e03c3dfc927d4fffcaf()
+        MyView.GetFocusedEditor().__nebed9e03c3dfc927d4fffcaf()
     End Sub
 #End Region
 
@@ -53,36 +53,36 @@ Partial Public Class FormFormulaWriter
     Public Sub ApplyEditorState(State As FontSettings.EditorState)
         Select Case State
             Case FontSettings.EditorState.Example1
-                SetInputLines(EventArgsType.__n7572920c2479d86b55ed3d99())
+                SetInputLines(EventArgsType.Example1Lines())
             Case FontSettings.EditorState.Example2
-                SetInputLines(EventArgsType.__n7b3b5ae16aef469d9bbc1dc3())
+                SetInputLines(EventArgsType.Example2Lines())
             Case FontSettings.EditorState.Example3
-                SetInputLines(EventArgsType.__n2c5e31faaa6afefc38aeb875())
+                SetInputLines(EventArgsType.Example3Lines())
         End Select
     End Sub
 #End Region
 
 #Region "Notifications"
     Public Sub NotifyEditorChanged()
-        MyView.l()
+        MyView.OnEditorChanged()
     End Sub
     Public Sub NotifySelectionChanged()
-        MyView.L()
+        MyView.OnEditorChanged()
     End Sub
     Public Sub NotifyCursorMoved()
-        MyView.m()
+        MyView.OnCursorMoved()
     End Sub
     Public Sub NotifyEditorEdited()
-        MyView.__nabb8f7029e6b0e7b85ee39d5()
+        MyView.OnEditorEdited()
     End Sub
     Public Sub NotifyEditorRefreshed()
-        MyView.__n55112ca377cb9d32aedcf686()
+        MyView.OnEditorRefreshed()
     End Sub
     Public Sub NotifyEditorValidated()
-        MyView.__n73ca9c97d3f5b0ce42b8737e()
+        MyView.OnEditorValidated()
     End Sub
     Public Sub NotifyDirtyChanged()
-        MyView.__nb9c4f48a0403f59578945494()
+        MyView.OnDirtyChanged()
     End Sub
 #End Region
 

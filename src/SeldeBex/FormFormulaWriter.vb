@@ -51,16 +51,16 @@ Partial Public Class FormFormulaWriter
 
         ' This is the same call the focus handlers make, done up front so Text_Input is registered
         ' before any editor gains focus.
-        MyView.__na55547628cbe661056833dd1(Text_Input)
-        MyView.__nfeded4beb3111c85686fc794 = Text_Output
-        MyView.__n63c094373a4b57e1d7c51a7a = Text_Result
-        MyView.__n3fa3454d96333fde8d620741 = Text_Input
+        MyView.SetFocusedEditor(Text_Input)
+        MyView.OutputEditor = Text_Output
+        MyView.ResultEditor = Text_Result
+        MyView.InputEditor = Text_Input
 
         ' Text_Output and Text_Result must be non-null once InitializeComponent returns, because
         ' these handlers and the native calls below dereference them.
-        AddHandler Text_Input.GotFocus, Sub() MyView.__na55547628cbe661056833dd1(Text_Input)
-        AddHandler Text_Output.GotFocus, Sub() MyView.__na55547628cbe661056833dd1(Text_Output)
-        AddHandler Text_Result.GotFocus, Sub() MyView.__na55547628cbe661056833dd1(Text_Result)
+        AddHandler Text_Input.GotFocus, Sub() MyView.SetFocusedEditor(Text_Input)
+        AddHandler Text_Output.GotFocus, Sub() MyView.SetFocusedEditor(Text_Output)
+        AddHandler Text_Result.GotFocus, Sub() MyView.SetFocusedEditor(Text_Result)
         AddHandler Me.LoadComplete, Sub() Text_Input.Focus()
         AddHandler Me.Shown, Sub() RefreshAsync(False)
 

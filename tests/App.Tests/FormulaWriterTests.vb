@@ -24,7 +24,7 @@ Public Class FormulaWriterTests
     End Function
 
     Private Shared Function Current() As RichTextEditor
-        Return Run(Function() Form().qt.__n8e420e6f1e821cf567e2ab18())
+        Return Run(Function() Form().qt.GetFocusedEditor())
     End Function
 
     Private Shared Sub Click(menu As String, entry As String)
@@ -42,7 +42,7 @@ Public Class FormulaWriterTests
         Run(Sub()
                 Dim rows = {"Normalization", "Substitution", "Multi_Substitution"}.Select(Function(n) FieldOf(Of StackLayout)(f, "Row_ToolBars_" & n).Items.Select(Function(i) i.Control).OfType(Of StyledButton)().ToArray()).ToArray()
                 Ed("Result").Text = ""
-                f.qt.__na55547628cbe661056833dd1(Ed("Result"))
+                f.qt.SetFocusedEditor(Ed("Result"))
                 rows(2)(1).PerformClick()
                 Assert.Equal(CStr(KeyCommands.Command8()), Ed("Result").Text)
             End Sub)
@@ -148,7 +148,7 @@ Public Class FormulaWriterTests
 
     <Fact>
     Public Sub ExamplesFillTheInput()
-        Dim examples = {__n7572920c2479d86b55ed3d99(), __n7b3b5ae16aef469d9bbc1dc3(), __n2c5e31faaa6afefc38aeb875()}
+        Dim examples = {Example1Lines(), Example2Lines(), Example3Lines()}
         For i = 1 To 3
             Click("Examples", $"Example {i} into input")
             Assert.Equal(String.Join(Environment.NewLine, examples(i - 1)), TextOf(Ed("Input")))
@@ -226,16 +226,16 @@ Public Class FormulaWriterTests
         Run(Sub() output.Focus())
         Wait(200)
         Run(Sub()
-                model.__na55547628cbe661056833dd1(result)
+                model.SetFocusedEditor(result)
                 output.Text = "changed"
                 Assert.Same(output, Current())
-                model.__na55547628cbe661056833dd1(result)
+                model.SetFocusedEditor(result)
                 output.CaretIndex = 2
                 Assert.Same(output, Current())
                 f.Title = "t"
                 input.Text = "edited"
                 Assert.Equal("t *", f.Title)
-                model.__na55547628cbe661056833dd1(result)
+                model.SetFocusedEditor(result)
                 f.NotifyEditorRefreshed()
             End Sub)
         Wait(200)

@@ -27,7 +27,7 @@ Public Class ProofTreeTests
     End Function
 
     Private Shared Sub SetInput(text As String)
-        Run(Sub() EventRaiser.GetInstance(Of EventArgsType)().__n3fa3454d96333fde8d620741.Text = text)
+        Run(Sub() EventRaiser.GetInstance(Of EventArgsType)().InputEditor.Text = text)
     End Sub
 
     ' The tree as "a(b,c),d".

@@ -249,7 +249,7 @@ Public Class ProofModel
     ''' </summary>
     Public Function GetTypeCalculusTerm() As VisualProofNode
         current = New VisualProofNode()
-        Dim text = If(EventRaiser.GetInstance(Of EventArgsType)()?.__n3fa3454d96333fde8d620741?.Text, String.Empty)
+        Dim text = If(EventRaiser.GetInstance(Of EventArgsType)()?.InputEditor?.Text, String.Empty)
         Dim open As New Stack(Of (Indent As Integer, Node As VisualProofNode))
         For Each line In text.Split({ControlChars.CrLf, ControlChars.Lf, ControlChars.Cr}, StringSplitOptions.None)
             If line.Trim() = String.Empty Then Continue For
