@@ -34,7 +34,7 @@ Partial Public Class FormFormulaWriter
         MyView.GetFocusedEditor().RequestPaste()
     End Sub
     Protected Sub DeleteFromFormula()
-        MyView.GetFocusedEditor().__nebed9e03c3dfc927d4fffcaf()
+        MyView.GetFocusedEditor().RequestDelete()
     End Sub
 #End Region
 
@@ -88,13 +88,13 @@ Partial Public Class FormFormulaWriter
 
 #Region "Help pages"
     Public Sub OpenHelpPage()
-        HelpLauncher.__na5da9841fa3011b3c456f511(CStr(EncodedStrings.DecodeText082()))
+        HelpLauncher.Open(CStr(EncodedStrings.DecodeText082()))
     End Sub
     Public Sub OpenExamplesPage()
-        HelpLauncher.__na5da9841fa3011b3c456f511(CStr(EncodedStrings.DecodeText081()))
+        HelpLauncher.Open(CStr(EncodedStrings.DecodeText081()))
     End Sub
     Public Sub OpenReleaseNotesPage()
-        HelpLauncher.__na5da9841fa3011b3c456f511(CStr(EncodedStrings.DecodeText080()))
+        HelpLauncher.Open(CStr(EncodedStrings.DecodeText080()))
     End Sub
 #End Region
 End Class

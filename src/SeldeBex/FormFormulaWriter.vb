@@ -130,7 +130,7 @@ Partial Public Class FormFormulaWriter
 #Region "SDI window menu management"
     Private Sub Main_DropDown_Opening()
         Try
-            If FontSettings.__n3e1a257e7e23659de3218478() Then
+            If FontSettings.ShowWindowMenu() Then
                 ' This Contains check stops the item being inserted twice. An index past the item
                 ' count throws, and the empty catch swallows that.
                 If Not Me.Menu.Items.Contains(MyWindow) Then Me.Menu.Items.Insert(9, MyWindow)

@@ -204,16 +204,16 @@ Public Class FormulaWriterTests
         Dim f = Form()
         Dim window = FieldOf(Of MenuItem)(f, "MyWindow")
         Dim submenu = Run(Function() CType(CType(f.Menu.Items(0), SubMenuItem).ControlObject, Gtk.MenuItem).Submenu)
-        Dim setting = __n3e1a257e7e23659de3218478
+        Dim setting = ShowWindowMenu
         For Each shown In {True, True, False}
-            __n3e1a257e7e23659de3218478 = shown
+            ShowWindowMenu = shown
             Run(Sub()
                     submenu.Show()
                     submenu.Hide()
                 End Sub)
             Run(Sub() Assert.Equal(If(shown, {9, 10}, {-1, 9}), {f.Menu.Items.IndexOf(window), f.Menu.Items.Count}))
         Next
-        __n3e1a257e7e23659de3218478 = setting
+        ShowWindowMenu = setting
     End Sub
 
     <Fact>

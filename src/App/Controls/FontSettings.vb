@@ -44,7 +44,7 @@ Public NotInheritable Class FontSettings
     ''' <summary>
     ''' Whether the formula writer's menu bar shows the SDI Window menu.
     ''' </summary>
-    Public Shared Property __n3e1a257e7e23659de3218478 As Boolean = True
+    Public Shared Property ShowWindowMenu As Boolean = True
 
     Public Shared Function IsWpf() As Boolean
         Return Eto.Platform.Instance.IsWpf
@@ -55,7 +55,7 @@ End Class
 ''' Opens an address with the desktop's launcher.
 ''' </summary>
 Public NotInheritable Class HelpLauncher
-    Public Shared Sub __na5da9841fa3011b3c456f511(url As String)
+    Public Shared Sub Open(url As String)
         Application.Instance.Open(url)
     End Sub
 End Class

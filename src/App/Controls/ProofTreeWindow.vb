@@ -184,7 +184,7 @@ Partial Public Class ProofTreeWindow
 		Return TreeItemExtensions.GetSelectedVisualProofNode(Of TreeNodeItem)(DirectCast(presenter.Model.GetRoot(), ITreeItem), true)
 	End Function
 	Public Sub OpenUrl()
-		HelpLauncher.__na5da9841fa3011b3c456f511(DirectCast(EncodedStrings.DecodeString161(), String))
+		HelpLauncher.Open(DirectCast(EncodedStrings.DecodeString161(), String))
 	End Sub
 	Public Sub NotifyStateChanged()
 		EventRaiser.Raise(Of EventArgsType)(New Object() {EventArgsType.StatusKind.StateChanged, Me})

@@ -18,7 +18,7 @@ Partial Public Class RichTextEditor
         Selection = New Range(Of Integer)(start, start + length - 1)
     End Sub
 
-    Public Sub __nebed9e03c3dfc927d4fffcaf()
+    Public Sub RequestDelete()
         MvvcBindings.InvokeNativeSub(Me, EncodedStrings.DecodeString087())
     End Sub
 
