@@ -122,7 +122,7 @@ Partial Public Class FormFormulaWriter
                 ' A write failure is reported under the dialog's title.
                 File.WriteAllText(Dialog.FileName, Text_Input.Text)
             Catch ex As Exception
-                FileDialogService.a1(Me, ex.Message, Dialog.Title, FileDialogService.FileDialogMode.Ok, FileDialogService.FileFilterKind.Error, Nothing)
+                FileDialogService.ShowMessage(Me, ex.Message, Dialog.Title, FileDialogService.FileDialogMode.Ok, FileDialogService.FileFilterKind.Error, Nothing)
             End Try
         End If
     End Sub
@@ -165,7 +165,7 @@ Partial Public Class FormFormulaWriter
 
         If Openfile.ShowDialog(Me) = DialogResult.Ok Then
             Dim Question As String = CStr(EncodedStrings.DecodeString048())
-            Select Case Await FileDialogService.a0(Me, Question, CStr(EncodedStrings.DecodeString049()),
+            Select Case Await FileDialogService.ShowMessageAsync(Me, Question, CStr(EncodedStrings.DecodeString049()),
                                   FileDialogService.FileDialogMode.YesNo, FileDialogService.FileFilterKind.Question,
                                   Nothing)
                 ' Only Yes replaces the input text. Any other outcome keeps it, and read failures

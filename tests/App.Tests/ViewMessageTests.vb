@@ -70,10 +70,10 @@ Public Class ViewMessageTests
         Dim seen As (Gtk.MessageType, Boolean, Boolean)
         Dim look = Sub(d As Gtk.MessageDialog) seen = (d.MessageType, d.GetWidgetForResponse(Gtk.ResponseType.Yes) IsNot Nothing, d.GetWidgetForResponse(Gtk.ResponseType.Cancel) IsNot Nothing)
         AnswerNextDialog(Of Gtk.MessageDialog)(Gtk.ResponseType.No, look)
-        Assert.Equal(DialogOutcome.No, Run(Function() a1(Nothing, "m", "t", FileDialogMode.YesNoCancel, FileFilterKind.Warning, Nothing)))
+        Assert.Equal(DialogOutcome.No, Run(Function() ShowMessage(Nothing, "m", "t", FileDialogMode.YesNoCancel, FileFilterKind.Warning, Nothing)))
         Assert.Equal((Gtk.MessageType.Warning, True, True), seen)
         AnswerNextDialog(Of Gtk.MessageDialog)(Gtk.ResponseType.Ok, look)
-        Assert.Equal(DialogOutcome.Ok, Run(Function() a0(Nothing, "m", "t", FileDialogMode.Ok, FileFilterKind.Error, Nothing).Result))
+        Assert.Equal(DialogOutcome.Ok, Run(Function() ShowMessageAsync(Nothing, "m", "t", FileDialogMode.Ok, FileFilterKind.Error, Nothing).Result))
         Assert.Equal((Gtk.MessageType.Error, False, False), seen)
     End Sub
 

@@ -157,7 +157,7 @@ Public Class DownloadWebView
             ' we finished loading with error
             '
 
-            FileDialogService.a1(Nothing, CStr(EncodedStrings.DecodeString069()) & ex.Message, CStr(EncodedStrings.DecodeString004()), FileDialogService.FileDialogMode.OK, FileDialogService.FileFilterKind.Error, Nothing)
+            FileDialogService.ShowMessage(Nothing, CStr(EncodedStrings.DecodeString069()) & ex.Message, CStr(EncodedStrings.DecodeString004()), FileDialogService.FileDialogMode.OK, FileDialogService.FileFilterKind.Error, Nothing)
 
             RaiseEvent XDocumentLoadedOrCancelled(Me, EventArgs.Empty)
         End Try
@@ -373,7 +373,7 @@ Public Class DownloadWebView
             ' Errors end the download, show a message and still raise the completion event so the
             ' progress indicators are reset.
             RaiseEvent XEndsDownloading(Me, New EventArgs())
-            FileDialogService.a1(Nothing, ex.Message, CStr(EncodedStrings.DecodeString004()), FileDialogService.FileDialogMode.OK, FileDialogService.FileFilterKind.Error, Nothing)
+            FileDialogService.ShowMessage(Nothing, ex.Message, CStr(EncodedStrings.DecodeString004()), FileDialogService.FileDialogMode.OK, FileDialogService.FileFilterKind.Error, Nothing)
             RaiseEvent XDocumentLoadedOrCancelled(Me, EventArgs.Empty)
 
         End Try

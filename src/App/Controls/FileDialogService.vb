@@ -38,14 +38,14 @@ Public Class FileDialogService
     Public Property MessageBoxType As FileFilterKind
     Public Property MessageBoxResult As DialogOutcome = DialogOutcome.None
 
-    Public Shared Function a0(parent As Object, text As String, title As String, buttons As FileDialogMode, type As FileFilterKind, container As DialogParent) As Task(Of DialogOutcome)
-        Return Task.FromResult(a1(parent, text, title, buttons, type, container))
+    Public Shared Function ShowMessageAsync(parent As Object, text As String, title As String, buttons As FileDialogMode, type As FileFilterKind, container As DialogParent) As Task(Of DialogOutcome)
+        Return Task.FromResult(ShowMessage(parent, text, title, buttons, type, container))
     End Function
 
     ''' <summary>
     ''' Raises the request and returns the outcome the user chose.
     ''' </summary>
-    Public Shared Function a1(parent As Object, text As String, title As String, buttons As FileDialogMode, type As FileFilterKind, container As DialogParent) As DialogOutcome
+    Public Shared Function ShowMessage(parent As Object, text As String, title As String, buttons As FileDialogMode, type As FileFilterKind, container As DialogParent) As DialogOutcome
         Dim request As New FileDialogService With {
             .ParentControl = parent, .MessageBoxText = text, .MessageBoxTitle = title,
             .Buttons = buttons, .MessageBoxType = type, .ParentWindowContainer = container}

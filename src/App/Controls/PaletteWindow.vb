@@ -74,7 +74,7 @@ Partial Public Class PaletteWindow
                 System.IO.File.WriteAllText(dialog.FileName, _pvoltageDisplayModel.PciDataContainer.GetSnapshot().SerializeToXmlDoc().OuterXml)
             Catch ex As Exception
                 'not encapsulating this.
-                FileDialogService.a1(Me, ex.Message, dialog.Title, FileDialogService.FileDialogMode.Ok, FileDialogService.FileFilterKind.Error, Nothing)
+                FileDialogService.ShowMessage(Me, ex.Message, dialog.Title, FileDialogService.FileDialogMode.Ok, FileDialogService.FileFilterKind.Error, Nothing)
             End Try
         End If
     End Sub

@@ -134,7 +134,7 @@ Partial Public Class ProofTreeWindow
 			Try
 				System.IO.File.WriteAllText(sfd.FileName, presenter.Model.ExportText())
 			Catch ex As Exception
-				FileDialogService.a1(Me, ex.Message, sfd.Title, FileDialogService.FileDialogMode.Ok, FileDialogService.FileFilterKind.Error, Nothing)
+				FileDialogService.ShowMessage(Me, ex.Message, sfd.Title, FileDialogService.FileDialogMode.Ok, FileDialogService.FileFilterKind.Error, Nothing)
 				Return
 			End Try
 		End If

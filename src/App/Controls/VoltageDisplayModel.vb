@@ -93,7 +93,7 @@ Public Class VoltageDisplayModel
                 tile.UpdateImage()
             Next
         Catch ex As Exception When TypeOf ex Is XmlException OrElse TypeOf ex Is FormatException OrElse TypeOf ex Is OverflowException OrElse TypeOf ex Is ArgumentException
-            If Not quiet Then FileDialogService.a1(parent, ex.Message, title, FileDialogService.FileDialogMode.Ok, FileDialogService.FileFilterKind.Error, Nothing)
+            If Not quiet Then FileDialogService.ShowMessage(parent, ex.Message, title, FileDialogService.FileDialogMode.Ok, FileDialogService.FileFilterKind.Error, Nothing)
         Finally
             Raise(VoltageDisplayCommands.CloseHourGlass, Nothing)
         End Try
