@@ -5,7 +5,7 @@ Imports LogicPalet
 
 Namespace SeldeBex
 Partial Public Class FormFormulaWriter
-    <Binding> Public qt As EventArgsType
+    <Binding> Public ViewModel As EventArgsType
 
     Private Sub InitializeComponent()
         Text_Output = New RichTextEditor With {.Wrap = False}
@@ -78,7 +78,7 @@ Partial Public Class FormFormulaWriter
         Dim row As New StackLayout With {.Orientation = Orientation.Horizontal, .Spacing = 5}
         For number = first To last
             Dim shortcut = number
-            row.Items.Add(New StyledButton(Sub() MyView.GetFocusedEditor().WriteText(ShortcutText(shortcut))))
+            row.Items.Add(New StyledButton(Sub() MyViewModel.GetFocusedEditor().WriteText(ShortcutText(shortcut))))
         Next
         Return row
     End Function

@@ -8,33 +8,33 @@ Partial Public Class FormFormulaWriter
 
 #Region "Otthont létrehozó metódusok"
     Private Sub Eto_CreateObjects()
-        qt = New EventArgsType(Me)
-        MyView = DirectCast(qt, EventArgsType)
+        ViewModel = New EventArgsType(Me)
+        MyViewModel = ViewModel
     End Sub
 #End Region
 
 #Region "Command action event handlers"
     Protected Sub UndoEdit()
-        If MyView.GetFocusedEditor() Is Text_Input Then
+        If MyViewModel.GetFocusedEditor() Is Text_Input Then
             Text_Input.PasteNewestImageAsync()
         End If
     End Sub
     Protected Sub RedoEdit()
-        If MyView.GetFocusedEditor() Is Text_Input Then
+        If MyViewModel.GetFocusedEditor() Is Text_Input Then
             Text_Input.PasteOldestImageAsync()
         End If
     End Sub
     Protected Sub CutSelection()
-        MyView.GetFocusedEditor().RequestCut()
+        MyViewModel.GetFocusedEditor().RequestCut()
     End Sub
     Protected Sub CopySelection()
-        MyView.GetFocusedEditor().RequestCopy()
+        MyViewModel.GetFocusedEditor().RequestCopy()
     End Sub
     Protected Sub PasteIntoFormula()
-        MyView.GetFocusedEditor().RequestPaste()
+        MyViewModel.GetFocusedEditor().RequestPaste()
     End Sub
     Protected Sub DeleteFromFormula()
-        MyView.GetFocusedEditor().RequestDelete()
+        MyViewModel.GetFocusedEditor().RequestDelete()
     End Sub
 #End Region
 
@@ -64,25 +64,25 @@ Partial Public Class FormFormulaWriter
 
 #Region "Notifications"
     Public Sub NotifyEditorChanged()
-        MyView.OnEditorChanged()
+        MyViewModel.OnEditorChanged()
     End Sub
     Public Sub NotifySelectionChanged()
-        MyView.OnEditorChanged()
+        MyViewModel.OnEditorChanged()
     End Sub
     Public Sub NotifyCursorMoved()
-        MyView.OnCursorMoved()
+        MyViewModel.OnCursorMoved()
     End Sub
     Public Sub NotifyEditorEdited()
-        MyView.OnEditorEdited()
+        MyViewModel.OnEditorEdited()
     End Sub
     Public Sub NotifyEditorRefreshed()
-        MyView.OnEditorRefreshed()
+        MyViewModel.OnEditorRefreshed()
     End Sub
     Public Sub NotifyEditorValidated()
-        MyView.OnEditorValidated()
+        MyViewModel.OnEditorValidated()
     End Sub
     Public Sub NotifyDirtyChanged()
-        MyView.OnDirtyChanged()
+        MyViewModel.OnDirtyChanged()
     End Sub
 #End Region
 

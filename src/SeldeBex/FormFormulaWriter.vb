@@ -7,7 +7,7 @@ Namespace SeldeBex
 Partial Public Class FormFormulaWriter
     Inherits ViewForm
 
-    Private MyView As EventArgsType
+    Private MyViewModel As EventArgsType
 
     ReadOnly MyShortCuts As DownloadWebView
 
@@ -41,7 +41,7 @@ Partial Public Class FormFormulaWriter
 
         Me.MyShortCuts = Nothing
 
-        ' This assigns MyView, so it must run before any MyView call below.
+        ' This assigns MyViewModel, so it must run before any MyViewModel call below.
         Eto_CreateObjects()
         InitializeComponent()
 
@@ -51,16 +51,16 @@ Partial Public Class FormFormulaWriter
 
         ' This is the same call the focus handlers make, done up front so Text_Input is registered
         ' before any editor gains focus.
-        MyView.SetFocusedEditor(Text_Input)
-        MyView.OutputEditor = Text_Output
-        MyView.ResultEditor = Text_Result
-        MyView.InputEditor = Text_Input
+        MyViewModel.SetFocusedEditor(Text_Input)
+        MyViewModel.OutputEditor = Text_Output
+        MyViewModel.ResultEditor = Text_Result
+        MyViewModel.InputEditor = Text_Input
 
         ' Text_Output and Text_Result must be non-null once InitializeComponent returns, because
         ' these handlers and the native calls below dereference them.
-        AddHandler Text_Input.GotFocus, Sub() MyView.SetFocusedEditor(Text_Input)
-        AddHandler Text_Output.GotFocus, Sub() MyView.SetFocusedEditor(Text_Output)
-        AddHandler Text_Result.GotFocus, Sub() MyView.SetFocusedEditor(Text_Result)
+        AddHandler Text_Input.GotFocus, Sub() MyViewModel.SetFocusedEditor(Text_Input)
+        AddHandler Text_Output.GotFocus, Sub() MyViewModel.SetFocusedEditor(Text_Output)
+        AddHandler Text_Result.GotFocus, Sub() MyViewModel.SetFocusedEditor(Text_Result)
         AddHandler Me.LoadComplete, Sub() Text_Input.Focus()
         AddHandler Me.Shown, Sub() RefreshAsync(False)
 

@@ -24,7 +24,7 @@ Public Class FormulaWriterTests
     End Function
 
     Private Shared Function Current() As RichTextEditor
-        Return Run(Function() Form().qt.GetFocusedEditor())
+        Return Run(Function() Form().ViewModel.GetFocusedEditor())
     End Function
 
     Private Shared Sub Click(menu As String, entry As String)
@@ -42,7 +42,7 @@ Public Class FormulaWriterTests
         Run(Sub()
                 Dim rows = {"Normalization", "Substitution", "Multi_Substitution"}.Select(Function(n) FieldOf(Of StackLayout)(f, "Row_ToolBars_" & n).Items.Select(Function(i) i.Control).OfType(Of StyledButton)().ToArray()).ToArray()
                 Ed("Result").Text = ""
-                f.qt.SetFocusedEditor(Ed("Result"))
+                f.ViewModel.SetFocusedEditor(Ed("Result"))
                 rows(2)(1).PerformClick()
                 Assert.Equal(CStr(KeyCommands.Command8()), Ed("Result").Text)
             End Sub)
@@ -190,7 +190,7 @@ Public Class FormulaWriterTests
 
     <Fact>
     Public Sub CommandFunctionAnswersItsKindsOnly()
-        Dim model = Form().qt
+        Dim model = Form().ViewModel
         Run(Sub()
                 Assert.Equal(EncodedStrings.DecodeText079(), model.Raise(CommandKind.GetCaption, Nothing))
                 Assert.Equal(True, model.Raise(CommandKind.InitNative, Nothing))
@@ -218,7 +218,7 @@ Public Class FormulaWriterTests
 
     <Fact>
     Public Sub NotificationsAndRefreshActOnTheForm()
-        Dim f = Form(), model = f.qt
+        Dim f = Form(), model = f.ViewModel
         Dim input = Ed("Input"), output = Ed("Output"), result = Ed("Result")
         Dim captions = {"Normalization", "Substitution", "Multi_Substitution"}.SelectMany(Function(n) Run(Function() FieldOf(Of StackLayout)(f, "Row_ToolBars_" & n).Items.Select(Function(i) CType(i.Control, StyledButton).GetCaption()).ToArray()))
         Assert.Equal({KeyCommands.Command1(), KeyCommands.Command2(), KeyCommands.Command3(), KeyCommands.Command4(),
