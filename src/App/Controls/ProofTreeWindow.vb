@@ -5,7 +5,6 @@ Namespace App.Controls
 Partial Public Class ProofTreeWindow
 	Inherits ViewForm
 	
-	Private presenterCore As Object
 	<Binding> Public presenter As HelpWindow
 	
 	'The tree grid; its Expanded and Collapsed events are handled
@@ -13,10 +12,8 @@ Partial Public Class ProofTreeWindow
 	
 	'Declare the presenter
 	Private Sub InitializePresenter()
-		' Both fields end up pointing at the same presenter instance, which is created with this
-		' view.
-		presenterCore = New HelpWindow(DirectCast(Me, IView))
-		presenter = DirectCast(presenterCore, HelpWindow)
+		' The presenter is created with this view.
+		presenter = New HelpWindow(Me)
 	End Sub
 	
 	Public Sub New ()
@@ -181,7 +178,7 @@ Partial Public Class ProofTreeWindow
 	End Sub
 	Public Function FindSelectedItem() as TreeNodeItem
 		' The selection is looked up from the model's root, not from the grid's DataStore.
-		Return TreeItemExtensions.GetSelectedVisualProofNode(Of TreeNodeItem)(DirectCast(presenter.Model.GetRoot(), ITreeItem), true)
+		Return TreeItemExtensions.GetSelectedVisualProofNode(Of TreeNodeItem)(presenter.Model.GetRoot(), true)
 	End Function
 	Public Sub OpenUrl()
 		HelpLauncher.Open(DirectCast(EncodedStrings.DecodeString161(), String))
@@ -196,15 +193,14 @@ Partial Public Class ProofTreeWindow
 	''' Handles the IView demands
 	''' What to do when sent a command?
 	''' </summary>
-	''' <param name="vim"></param>
+	''' <param name="args"></param>
 	''' <remarks></remarks>
 	#Disable Warning BC42105 ' Function doesn't return a value on all code paths
-	#Disable Warning BC42105 ' Function doesn't return a value on all code paths
-	Public Overrides Sub ProcessControllerMessage(vim as Object())
+	Public Overrides Sub ProcessControllerMessage(args as Object())
 		' A call with no arguments, or whose first argument is not a PresenterCommand, is ignored
 		' without even setting the focus.
-		If vim.Count <> 0 AndAlso TypeOf vim(0) Is HelpWindow.PresenterCommand Then
-			Select Case DirectCast(vim(0), HelpWindow.PresenterCommand)
+		If args.Count <> 0 AndAlso TypeOf args(0) Is HelpWindow.PresenterCommand Then
+			Select Case DirectCast(args(0), HelpWindow.PresenterCommand)
 				Case HelpWindow.PresenterCommand.Clear
 					FocusTree																			'first set focus
 				Case HelpWindow.PresenterCommand.ShowNewRule
@@ -212,7 +208,7 @@ Partial Public Class ProofTreeWindow
 					ExecuteAsync(Nothing)
 				Case HelpWindow.PresenterCommand.ShowNewEmptyTree
 					FocusTree																			'first set focus
-					ExecuteAsync(CType(presenter.Model.GetTypeCalculusTerm(), VisualProofNode))
+					ExecuteAsync(presenter.Model.GetTypeCalculusTerm())
 				Case HelpWindow.PresenterCommand.ShowNewHistory
 					FocusTree																			'first set focus
 					ExecuteAsync(presenter.Model.GetCurrentProofNode())
@@ -220,8 +216,8 @@ Partial Public Class ProofTreeWindow
 					FocusTree																			'first set focus
 					' The second argument is used only when it is a VisualProofNode; otherwise
 					' ExecuteAsync is called with Nothing.
-					If vim.Count > 1 AndAlso TypeOf vim(1) Is VisualProofNode Then
-						ExecuteAsync(CType(vim(1), VisualProofNode))
+					If args.Count > 1 AndAlso TypeOf args(1) Is VisualProofNode Then
+						ExecuteAsync(CType(args(1), VisualProofNode))
 					Else
 						ExecuteAsync(Nothing)
 					End If
@@ -229,8 +225,8 @@ Partial Public Class ProofTreeWindow
 					FocusTree																			'first set focus
 					' Without an Integer() as the second argument, this command only sets the
 					' focus.
-					If vim.Count > 1 AndAlso TypeOf vim(1) Is Integer() Then
-						SelectRows(CType(vim(1), Integer()))
+					If args.Count > 1 AndAlso TypeOf args(1) Is Integer() Then
+						SelectRows(CType(args(1), Integer()))
 					End If
 				Case Else
 					FocusTree
@@ -238,15 +234,14 @@ Partial Public Class ProofTreeWindow
 		End If
 	End Sub
 	#Enable Warning BC42105 ' Function doesn't return a value on all code paths
-	#Enable Warning BC42105 ' Function doesn't return a value on all code paths
 	''' <summary>
 	''' Handles the IView events
 	''' What to do when sent an event to return?
 	''' </summary>
-	''' <param name="vie"></param>
+	''' <param name="command"></param>
 	''' <returns></returns>
 	''' <remarks></remarks>
-	Public Overrides Function ExecuteCommand(ByVal vie As [Enum], ByVal lgs() As Object) As Object
+	Public Overrides Function ExecuteCommand(ByVal command As [Enum], ByVal args() As Object) As Object
 		' This always returns Nothing, whatever the event or arguments.
 		Return Nothing
 	End Function
