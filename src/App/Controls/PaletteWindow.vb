@@ -15,7 +15,7 @@ Partial Public Class PaletteWindow
     '----------------------------------------------------------------------------------
     Private Sub InitializeComponent()
         _viewModel = New VoltageDisplayModel(Me)
-        _pvoltageDisplayModel = CType(_viewModel, VoltageDisplayModel)
+        _pvoltageDisplayModel = _viewModel
     End Sub
     #End Region
     

@@ -214,7 +214,7 @@ Public Class HelpWindow
         Dim request As New InputRequest With {
             .Owner = View, .Title = "Status",
             .Message = "Status of the selected nodes (" & String.Join(", ", [Enum].GetNames(GetType(IconKind))) & "):",
-            .DefaultText = DirectCast(nodes(0), ITreeItem).GetIcon().ToString()}
+            .DefaultText = nodes(0).GetIcon().ToString()}
         Dim answer = request.Ask()
         Dim kind As IconKind
         If answer.Response = InputRequest.ResponseKind.Ok AndAlso [Enum].TryParse(answer.ResponseText, True, kind) Then Mark(nodes, kind)

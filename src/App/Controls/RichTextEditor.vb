@@ -236,7 +236,7 @@ Partial Public Class RichTextEditor : Inherits RichTextArea : Implements DialogP
             (Not TypeOf contents.Item(1) Is Integer) Then
             contentsunpacked = Nothing
         Else
-            contentsunpacked = New Tuple(Of Byte(), Integer, Object)(DirectCast(contents.Item(0), Byte()), DirectCast(contents.Item(1), Integer), CObj(contents.Item(2)))
+            contentsunpacked = New Tuple(Of Byte(), Integer, Object)(DirectCast(contents.Item(0), Byte()), DirectCast(contents.Item(1), Integer), contents.Item(2))
         End If
         Return contentsunpacked
     End Function
