@@ -159,7 +159,7 @@ Namespace SeldeBex
             ' ms; with a timeout of 1000 it waits up to 11 times, about 1100 ms.
             While Not (p(0) Is Nothing) AndAlso n1 * singleTimeout <= millisecondTimeout
 
-                Await Task.Delay(100)
+                Await Task.Delay(singleTimeout)
                 n1 += 1
 
             End While

@@ -264,18 +264,18 @@ Partial Public Class PaletteWindow
         End Sub
 
         Public Sub UpdateImageNormal()
-            Image = IconFactory.GetImage(XFigure, 56, _imageType, Nothing)
+            Image = IconFactory.GetImage(XFigure, IconFactory.DefaultSize, _imageType, Nothing)
         End Sub
 
         Public Sub UpdateImageHighlighted()
             ' This is a 70% grey at 60% alpha, passed to the icon factory for the highlight.
             Dim rgba = New Color(0.7F, 0.7F, 0.7F, 0.6F)
-            Image = IconFactory.GetImage(XFigure, 56, _imageType, rgba)
+            Image = IconFactory.GetImage(XFigure, IconFactory.DefaultSize, _imageType, rgba)
         End Sub
 
         Public Sub UpdateImage() Implements IDrawingFigureMono.UpdateImage
             If Not Me._isPlaceHolderImage Then
-                Image = IconFactory.GetImage(XFigure, 56, _imageType, Nothing)
+                Image = IconFactory.GetImage(XFigure, IconFactory.DefaultSize, _imageType, Nothing)
                 ' For the selected tile, the highlighted image replaces the plain one just drawn.
                 ' Placeholders are never highlighted and never refresh the selection.
                 If Me Is _ownerModel?.GetSelectedFigure() Then
@@ -283,7 +283,7 @@ Partial Public Class PaletteWindow
                 End If
                 _ownerModel?.RefreshSelection()
             Else
-                Image = IconFactory.GetImage(XFigure, 28, _imageType, Nothing)
+                Image = IconFactory.GetImage(XFigure, IconFactory.SmallSize, _imageType, Nothing)
             End If
         End Sub
 
