@@ -255,7 +255,7 @@ Public Class DownloadWebView
         LoadDocument(content, purl)
     End Sub
 
-    Public Function GetDivContent(purl As String) As String Implements BrowserControlAdapter.GetDivContent
+    Public Function GetDivContent(pdiv_id As String) As String Implements BrowserControlAdapter.GetDivContent
         '
         ' get the full html 
         '
@@ -263,7 +263,7 @@ Public Class DownloadWebView
         Dim ghtml As String = Mcurrent_html
         ' Exactly one occurrence of the start marker is required; none or several give an empty
         ' result.
-        Dim arr = ghtml.Split(New String() {String.Format(CStr(EncodedStrings.DecodeString066()), purl)}, StringSplitOptions.None)
+        Dim arr = ghtml.Split(New String() {String.Format(CStr(EncodedStrings.DecodeString066()), pdiv_id)}, StringSplitOptions.None)
 
         '
         ' return error if not found
