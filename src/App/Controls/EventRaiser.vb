@@ -130,12 +130,6 @@ Partial Public MustInherit Class ViewForm
         MyBase.OnClosing(e)
     End Sub
 
-    Friend ReadOnly Property _UiPropBaseEx As ViewForm
-        Get
-            Return Me
-        End Get
-    End Property
-
     ''' <summary>
     ''' The container that hosts this view; Nothing for a top-level form.
     ''' </summary>

@@ -33,7 +33,7 @@ Namespace App.Controls
                 Dim uiControl As ViewForm = Nothing
                 bounds = New Dictionary(Of DialogParent, Tuple(Of Integer, Integer))
                 For Each uiControl In ViewForm.AllInstances()
-                    iUIControlBaseInternal = uiControl._UiPropBaseEx.___View_Get_Ancestor()
+                    iUIControlBaseInternal = uiControl.___View_Get_Ancestor()
                     ' When several forms share an ancestor, Add throws on the duplicate key. The
                     ' empty Catch skips it and keeps the size recorded first.
                     Try
