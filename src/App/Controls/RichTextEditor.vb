@@ -131,9 +131,9 @@ Partial Public Class RichTextEditor : Inherits RichTextArea : Implements DialogP
         ' Callers never receive Nothing, while SetText refuses it.
         Return If(Text, String.Empty)
     End Function
-    Public Sub SetText(h As String) Implements DialogParent.SetText
-        If h Is Nothing Then Throw New ArgumentNullException
-        Text = h
+    Public Sub SetText(value As String) Implements DialogParent.SetText
+        If value Is Nothing Then Throw New ArgumentNullException
+        Text = value
     End Sub
 
     Public Function GetSelectedText() As String Implements DialogParent.GetSelectedText
